@@ -1,0 +1,52 @@
+Partial Class FrmHauptform
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents PanelOben As Panel
+    Friend WithEvents CmdExit As Button
+    Friend WithEvents TVBPTabellen As TreeView
+    Friend WithEvents Cmd1_Auslesen As Button
+    Friend WithEvents Cmd2_DatenbankAnlegen As Button
+    Friend WithEvents Cmd3_TabellenAnlegen As Button
+    Friend WithEvents PBarFortschritt As ProgressBar
+    Friend WithEvents LblPBarFortschritt As Label
+    Friend WithEvents Cmd4_FelderAnlegen As Button
+    Friend WithEvents Cmd5_DatenAuslesen As Button
+    Friend WithEvents CmdProtokollordner_Öffnen As Button
+    Friend WithEvents LblAuslesenTabelle As Label
+    Friend WithEvents TxtAuslesenTabelle As TextBox
+    Friend WithEvents LblAuslesenAnzahlFelder As Label
+    Friend WithEvents TxtAuslesenAnzahlFelder As TextBox
+    Friend WithEvents LblAuslesenAnzahlDatensätze As Label
+    Friend WithEvents TxtAuslesenAnzahlDatensätze As TextBox
+    Friend WithEvents PBarTabellenfortschritt As ProgressBar
+    Friend WithEvents TxtAuslesenAnzahlDatensatzcounter As TextBox
+    Friend WithEvents LblSchraegstrich As Label
+    Friend WithEvents CmdTVHakenAlle As Button
+    Friend WithEvents CmdTVHakenKeine As Button
+    Friend WithEvents LblZeitStart As Label
+    Friend WithEvents LblZeitStop As Label
+    Friend WithEvents TxtZeitStart As TextBox
+    Friend WithEvents TxtZeitStop As TextBox
+    Friend WithEvents LblZeitJetzt As Label
+    Friend WithEvents TxtZeitJetzt As TextBox
+    Friend WithEvents CmdAbbruch As Button
+    Friend WithEvents ChkKannFortsetzen As CheckBox
+    Friend WithEvents GrpBoxOptionen As GroupBox
+    Friend WithEvents CmdDBSQLite As Button
+    Friend WithEvents TxtDBSQLite As TextBox
+    Friend WithEvents CmdSQLiteBrowser As Button
+    Friend WithEvents BGW6_SQLiteDatenAuslesen As System.ComponentModel.BackgroundWorker
+    Friend WithEvents CmdDokumente As Button
+    Friend WithEvents CmdDBSQLiteFolder As Button
+    Friend WithEvents CmdTempDokOrdner As Button
+    Friend WithEvents TxtTempDokOrdner As TextBox
+    Friend WithEvents LblTempDokOrdner As Label
+    Friend WithEvents LblAnleitung As Label
+    Friend WithEvents PBoxLinksOben As PictureBox
+    Friend WithEvents PBoxRechtsUnten As PictureBox
+    Friend WithEvents PBoxLinksUnten As PictureBox
+    Friend WithEvents PBoxRechtsOben As PictureBox
+    Friend WithEvents CmdAnleitung As Button
+    Friend WithEvents LblRotHinweis As Label
+    Friend WithEvents ChkOptionOhneLtzAend As CheckBox
+End Class
