@@ -199,7 +199,7 @@ Partial Public Class FrmHauptform
                 ' for the worker to finish.
                 .RunWorkerAsync(Aufrufparameter)
                 While BGW6_SQLiteDatenAuslesen.IsBusy = True And Abbruch_Geklickt = False
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                 End While
 
             End With

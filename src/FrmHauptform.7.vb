@@ -285,7 +285,7 @@ NÄCHSTE_SCHLEIFE:
     End Sub
 
     Private Sub CmdAnleitung_Click(sender As Object, e As EventArgs) Handles CmdAnleitung.Click
-        PDFdatei_Aufrufen(Application.StartupPath & "\BPBackup2SQL" & " Anleitung.pdf")
+        PDFdatei_Aufrufen(System.Windows.Forms.Application.StartupPath & "\BPBackup2SQL" & " Anleitung.pdf")
     End Sub
 
     Private Sub LblMandant_TextChanged(sender As Object, e As EventArgs) Handles LblMandant.TextChanged

@@ -48,7 +48,7 @@ Partial Public Class FrmHauptform
                 Abbruch_Geklickt = True
                 Me.CmdExit.BackColor = Color.Orange
                 Me.Refresh()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 Threading.Thread.Sleep(1000)
                 durchläufe = durchläufe + 1
             Else
@@ -304,7 +304,7 @@ Partial Public Class FrmHauptform
                 Abbruch_Geklickt = True
                 Me.CmdExit.BackColor = Color.Orange
                 Me.Refresh()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 Threading.Thread.Sleep(1000)
                 durchläufe = durchläufe + 1
             Else

@@ -280,9 +280,9 @@ Fehler:
                             ' The end date stays valid for the whole of that day: adding one day
                             ' moves expiry to midnight after it. The text is converted to a date
                             ' by DateAdd.
-                            If DateAdd(DateInterval.Day, 1, Lizenzinhalt) < Now Then
+                            If DateAdd(DateInterval.Day, 1, CDate(Lizenzinhalt)) < Now Then
                                 mdlVerschlüsselung.CSProgrammLizenz.LizenzEndeDatum = "31.12.1999"
-                                Meldung = "Lizenzendedatum aus Lizenz: *" & DateAdd(DateInterval.Day, 1, Lizenzinhalt).ToString
+                                Meldung = "Lizenzendedatum aus Lizenz: *" & DateAdd(DateInterval.Day, 1, CDate(Lizenzinhalt)).ToString
                                 Protokoll.WriteEntry(Meldung, 999)
                                 Enddatumfalsch = True
                             Else
