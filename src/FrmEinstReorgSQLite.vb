@@ -316,8 +316,7 @@ Public Class FrmEinstReorgSQLite
         For Each FileItem As FileInfo In myDBDir.GetFiles
             If FileItem.Extension.ToLower = ".sqlite" Then
                 ' The seven characters removed are ".sqlite". The extension match ignores case, so
-                ' "Daten.SQLite" is listed as "Daten" and later opened as "Daten.sqlite", which
-                ' Windows resolves because paths are case-insensitive.
+                ' "Daten.SQLite" is listed as "Daten".
                 LBoxSQLiteDateien.Items.Add(Microsoft.VisualBasic.Strings.Left(FileItem.Name, FileItem.Name.Length - 7))
             End If
         Next
@@ -338,7 +337,8 @@ Public Class FrmEinstReorgSQLite
             End If
             Exit Sub
         End Try
-        SQLiteConnectToDatabase(TxtSQLiteDBOrdner.Text & "\" & LBoxSQLiteDateien.SelectedItem.ToString & ".sqlite", False)
+        ' The listed file itself is opened, whatever the case of its extension.
+        SQLiteConnectToDatabase(Directory.GetFiles(TxtSQLiteDBOrdner.Text, LBoxSQLiteDateien.SelectedItem.ToString & ".*").First(Function(Datei) Path.GetExtension(Datei).ToLower = ".sqlite"), False)
         tbNames = SQLite_GetAllTableNames()
         For Each tName As String In tbNames
             LBox_SQLitetabellen.Items.Add(tName)

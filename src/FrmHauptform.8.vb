@@ -99,7 +99,7 @@ Partial Public Class FrmHauptform
 
                     ' Single quotes in the path are doubled for the SQL literal. The schema alias
                     ' is the file name plus "DB".
-                    cmdMaster.CommandText = "Attach '" & (AktuellePfadDatenbank & dateiname).Replace("'", "''") & ".SQLITE' AS " & dateiname & "DB;"
+                    cmdMaster.CommandText = "Attach '" & (AktuellePfadDatenbank & dateiname).Replace("'", "''").Replace("\", IO.Path.DirectorySeparatorChar) & ".SQLITE' AS " & dateiname & "DB;"
                     cmdMaster.ExecuteNonQuery()
 
                     ' sqlite_sequence is internal to SQLite and cannot be created by hand, so it

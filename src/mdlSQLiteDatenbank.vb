@@ -270,7 +270,7 @@ Module mdlSQLiteDatenbank
         ' leave the file inconsistent and ROLLBACK cannot reliably undo changes. DefaultTimeout is
         ' in seconds.
         Dim CSB As New SQLiteConnectionStringBuilder() With {
-            .DataSource = Datenbankname,
+            .DataSource = Datenbankname.Replace("\", IO.Path.DirectorySeparatorChar),
             .Version = 3,
             .PageSize = 4096,
             .JournalMode = SQLiteJournalModeEnum.Off,
@@ -446,7 +446,7 @@ Module mdlSQLiteDatenbank
     ''' </summary>
     Public Function SQLiteCreateDatabase(Datenbankname_mit_PFad As String) As Boolean
         Dim verbindung As New SQLiteConnection
-        Dim DBConString = "Data Source=" & Datenbankname_mit_PFad & ";Version=3;"
+        Dim DBConString = "Data Source=" & Datenbankname_mit_PFad.Replace("\", IO.Path.DirectorySeparatorChar) & ";Version=3;"
         If Not My.Computer.FileSystem.FileExists(Datenbankname_mit_PFad) Then
             ' Create File
             Try
