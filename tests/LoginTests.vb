@@ -8,6 +8,11 @@ Public Class LoginTests
                       Assert.Equal("Mandant:DEMO", Haupt.LblMandant.Text)
                       Assert.True(Haupt.Visible)
                       Assert.Equal("KEINE LIZENZ", Haupt.LblLizenz.Text)
+                      Assert.Contains("DEMO", CStr(Microsoft.Win32.Registry.GetValue(Einstellungen, "BPMANDANTENLISTE", "")).Split(","c))
+                      ' The password is saved encrypted and comes back for the autologon (/M).
+                      Dim Gespeichert = CStr(Microsoft.Win32.Registry.GetValue(Einstellungen, "BPKENNWORT", ""))
+                      Assert.NotEqual("geheim", Gespeichert)
+                      Assert.Equal("geheim", Text_Entschluesseln("<PASSWORD-ENCRYPTION-KEY>", Gespeichert, True))
 
                       My.MyProject.Forms.FrmHauptform = Nothing
                       My.MyProject.Forms.FrmLogin = Nothing
@@ -18,5 +23,54 @@ Public Class LoginTests
                       Assert.False(My.MyProject.Forms.FrmHauptform.Visible)
                   End Sub)
         Assert.Contains("Zugangsdaten ungültig", AlleMeldungen)
+    End Sub
+
+    <Fact>
+    Public Sub Unbekannter_Mandant_lässt_den_Login_offen()
+        Meldungen.Clear()
+        Ausführen(Sub()
+                      My.MyProject.Forms.FrmHauptform = Nothing
+                      My.MyProject.Forms.FrmLogin = Nothing
+                      StandInEinrichten()
+                      Dim Login = Anmelden("GIBTESNICHT")
+                      Assert.True(Login.Visible)
+                      Assert.Equal("", Login.TxtBPKennwort.Text)
+                  End Sub)
+        Assert.Contains("Die Anmeldung an den Mandanten ist ungültig", AlleMeldungen)
+    End Sub
+
+    <Fact>
+    Public Sub Ohne_Lizenzdatei_läuft_das_Programm_als_ungültige_Demo()
+        Ausführen(Sub()
+                      StandInEinrichten()
+                      CSProgrammName = "BPBackup2SQL"
+                      CSProgrammLizenz.LizenzMindestDatum = CDate("01.09.2023")
+                      CSProgrammLizenz.LizenzIstGueltig = True
+                      CSProgrammLizenz.IST_DEMOVERSION = False
+                      CSProgrammLizenz.KDName = "Alt"
+                      CSProgrammLizenzcheck()
+                  End Sub)
+        Assert.False(File.Exists(Path.Combine(CommonAppDataFolder, "Lizenz", "BPBackup2SQL.CS")))
+        Assert.False(CSProgrammLizenz.LizenzIstGueltig)
+        Assert.True(CSProgrammLizenz.IST_DEMOVERSION)
+        Assert.Equal("", CSProgrammLizenz.KDName)
+        Assert.True(CSProgrammLizenz.LizenzEndeDatum < Now)
+    End Sub
+
+    <Fact>
+    Public Sub Versionsprüfung_liest_die_registrierte_büroplus_Datei()
+        StandInEinrichten()
+        Dim Mit = BPVersion_Registry()
+        Assert.EndsWith("|7012", Mit)
+        Assert.StartsWith("Büroplus NexT", Mit)
+        Using Schlüssel = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\microtech\Buero Plus\NexT", True)
+            Schlüssel.DeleteValue("Programmpfad")
+        End Using
+        Try
+            Dim Ohne = BPVersion_Registry()
+            Assert.Equal("0", Mid(Ohne, InStr(Ohne, "|") + 1))
+        Finally
+            StandInEinrichten()
+        End Try
     End Sub
 End Class
