@@ -134,17 +134,23 @@ Partial Public Class FrmHauptform
             End If
 
             'CSParentID = Possible Table und Parent Table - auch wenn wir hier keine Hauptdatei haben, bleiben wir bei der Bezeichnung der Feature OO-Node-Struktur
-            Call SQLiteCreateTableField(Tab, "CSPARENTID", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
+            ' The description is written only with the new column, so running this step again adds
+            ' no second row.
+            If Not SQLiteCheckIfFieldExists(Tab, "CSPARENTID", Nothing) Then
+                Call SQLiteCreateTableField(Tab, "CSPARENTID", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
-            SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE, FELD, KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSPARENTID','CS ID der uebergeordneten Tabelle','INTEGER',0)"
-            Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+                SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE, FELD, KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSPARENTID','CS ID der uebergeordneten Tabelle','INTEGER',0)"
+                Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+            End If
 
             'Damit eine Unterabfrage funktioniert ist es notwendig (wie wir bei der ANR im Artikel gesehen haben), den Wert CSIDFORCHILD an die ANR weiterzugeben
             '(später auch OWNRExcalculation in der ERP-Tabelle)
-            Call SQLiteCreateTableField(Tab, "CSIDFORCHILD", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
+            If Not SQLiteCheckIfFieldExists(Tab, "CSIDFORCHILD", Nothing) Then
+                Call SQLiteCreateTableField(Tab, "CSIDFORCHILD", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
-            SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSIDFORCHILD','CS ID fuer untergrordnete nested Tabelle','INTEGER',0)"
-            Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+                SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSIDFORCHILD','CS ID fuer untergrordnete nested Tabelle','INTEGER',0)"
+                Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+            End If
 
             GlobaleIndexNummerierung = GlobaleIndexNummerierung + 1
             ' The existence check with True looks for the suffix, matching the like

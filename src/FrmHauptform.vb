@@ -111,10 +111,12 @@ Partial Public Class FrmHauptform
             My.Computer.Registry.CurrentUser.CreateSubKey("Software\Allerex\BPBackup2SQL")
         End If
 
-        ' The key is ensured above, so a missing value falls back to the empty default.
-        Me.TxtDBSQLite.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\", "SQLITEORDNER", "")
+        ' The key is ensured above, so a missing value falls back to the empty default. The login
+        ' sets LblMandant before Show, so the client's own folders are already in place here and
+        ' the last used ones only fill what the client has not saved.
+        If Me.TxtDBSQLite.Text = "" Then Me.TxtDBSQLite.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\", "SQLITEORDNER", "")
 
-        Me.TxtTempDokOrdner.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\", "TEMPDOKORDNER", "")
+        If Me.TxtTempDokOrdner.Text = "" Then Me.TxtTempDokOrdner.Text = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\", "TEMPDOKORDNER", "")
 
         ' Version lesen und in der Registry speichern.
         BPVersion_Registry()

@@ -685,7 +685,7 @@ Module mdlSQLiteDatenbank
         Return CREATED
     End Function
     Public Function SQLite_GetGlobaleIndexNummerierung(IndexEndung As String) As Integer
-        Dim SQL As String = "Select Case max(cast(Replace(substr(sqlite_master.name, 4), '" & IndexEndung & "', '') As Integer)) from sqlite_master where sqlite_master.name Like '%" & IndexEndung & "' order by name"
+        Dim SQL As String = "Select max(cast(Replace(substr(sqlite_master.name, 4), '" & IndexEndung & "', '') As Integer)) from sqlite_master where sqlite_master.name Like '%" & IndexEndung & "' order by name"
         Dim Result As Integer = SQLiteGetOneIntegerValue(SQL)
         Return Result
     End Function
