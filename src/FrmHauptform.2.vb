@@ -53,8 +53,7 @@ Partial Public Class FrmHauptform
 
             ' Names without a backslash are base tables and get their own file; a name such as
             ' "ARTIKEL\ANR" goes into the parent's file ARTIKEL.SQLITE as table ARTIKEL_ANR.
-            ' SQLITEDBExists is True only for base tables and gates the description and price
-            ' tables below.
+            ' SQLITEDBExists is True only for base tables and gates the price tables below.
             If ICH1.Contains("\") = False Then
                 SQLiteDatabase = TxtDBSQLite.Text & "\" & ICH1 & ".SQLITE"
                 SQLITEDBExists = True
@@ -87,19 +86,15 @@ Partial Public Class FrmHauptform
             Protokoll.WriteEntry(Tab, EventLogEntryType.Information)
 
             'Bevor wir irgendwas anderes anlegen die Feldbezeichnungstabelle anlegen
-            If SQLITEDBExists = True Then
-
-                ' The description table must exist before the inserts further down. Child entries
-                ' write into the parent's file, so they rely on the parent entry having created it
-                ' there.
-                Call SQLiteCreateTable("CS_FELDBEZEICHNUNGEN", "CSID", Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "TABELLE", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELD", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "KOMMENTAR", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDTYP", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDLAENGE", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
-
-            End If
+            ' The description table must exist before the inserts further down. Child entries write
+            ' into the parent's file and may come before the parent (the checked set keeps no
+            ' order), so every entry makes sure of it.
+            Call SQLiteCreateTable("CS_FELDBEZEICHNUNGEN", "CSID", Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "TABELLE", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELD", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "KOMMENTAR", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDTYP", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDLAENGE", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
             ''''''''''''''''''''''''' Basistabelle anlegen  ,
             Protokoll.WriteEntry("Tabelle: " & Tab & " wird angelegt.", EventLogEntryType.Information)

@@ -159,6 +159,9 @@ Public Class HauptfensterTests
 
                       Knoten(Haupt, "Artikel").Checked = True
                       Knoten(Haupt, "Vorgang").Checked = True
+                      ' Ticked again, the nested table comes before its table in the checked set.
+                      Knoten(Haupt, "Vorgang").Nodes(0).Checked = False
+                      Knoten(Haupt, "Vorgang").Nodes(0).Checked = True
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Dim Artikel = Path.Combine(Haupt.TxtDBSQLite.Text, "ARTIKEL.SQLITE")
                       Dim Vorgang = Path.Combine(Haupt.TxtDBSQLite.Text, "VORGANG.SQLITE")
@@ -173,8 +176,8 @@ Public Class HauptfensterTests
                       Assert.Equal({"CS_FELDBEZEICHNUNGEN", "VORGANG", "VORGANGSEL", "VORGANG_POSITION", "VORGANG_POSITIONSEL"}, Tabellen(Vorgang))
                       Assert.Equal({"VORGANG", "VORGANG", "VORGANG_POSITION", "VORGANG_POSITION"}, Lesen(Vorgang, "select TABELLE from CS_FELDBEZEICHNUNGEN order by TABELLE"))
                       ' Every table of the file gets its own CSIDFORCHILD index, numbered on from the highest.
-                      Assert.Equal({"IDX1_CSIDFORCHILD VORGANG", "IDX2_CSIDFORCHILD VORGANG_POSITION"},
-                                   Lesen(Vorgang, "select name || ' ' || tbl_name from sqlite_master where name like '%_CSIDFORCHILD' order by name"))
+                      Assert.Equal({"IDX1_CSIDFORCHILD", "IDX2_CSIDFORCHILD"}, Lesen(Vorgang, "select name from sqlite_master where name like '%_CSIDFORCHILD' order by name"))
+                      Assert.Equal({"VORGANG", "VORGANG_POSITION"}, Lesen(Vorgang, "select tbl_name from sqlite_master where name like '%_CSIDFORCHILD' order by tbl_name"))
                       Assert.Empty(Tabellen(Path.Combine(Haupt.TxtDBSQLite.Text, "ADRESSEN.SQLITE")))
                       Assert.True(Haupt.Cmd4_FelderAnlegen.Enabled)
                   End Sub)
