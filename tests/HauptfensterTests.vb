@@ -38,9 +38,9 @@ Public Class HauptfensterTests
         Return String.Join(",", Haupt.TVBPTabellen.Nodes.Cast(Of TreeNode).SelectMany(Function(k) {k}.Concat(k.Nodes.Cast(Of TreeNode))).Where(Function(k) k.Checked).Select(Function(k) k.Name))
     End Function
 
-    ''' <summary>The main window after step 1 (and 2), the given tables ticked.</summary>
-    Private Shared Function Bereit(Mandant As String, DatenbankAnlegen As Boolean, ParamArray Haken() As String) As FrmHauptform
-        Dim Haupt = Hauptfenster(Mandant)
+    ''' <summary>The main window of DEMO after step 1 (and 2), the given tables ticked.</summary>
+    Private Shared Function Bereit(DatenbankAnlegen As Boolean, ParamArray Haken() As String) As FrmHauptform
+        Dim Haupt = Hauptfenster("DEMO")
         Haupt.Cmd1_Auslesen.PerformClick()
         If DatenbankAnlegen Then Haupt.Cmd2_DatenbankAnlegen.PerformClick()
         For Each Tabelle In Haken
@@ -81,7 +81,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Haken_zeigen_Datensatzzahlen_und_ziehen_Haupt_und_Untertabellen_mit()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", False, "Artikel")
+                      Dim Haupt = Bereit(False, "Artikel")
                       Assert.Equal("Artikel (3 BP Datensätze  [Fortsetzen möglich]  | davon eingelesen: ---)", Knoten(Haupt, "Artikel").Text)
 
                       Haupt.Cmd2_DatenbankAnlegen.PerformClick()
@@ -118,7 +118,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Auswahl_wird_je_Mandant_gespeichert_und_genau_so_geladen()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", False, "Artikel", "Vorgang")
+                      Dim Haupt = Bereit(False, "Artikel", "Vorgang")
                       Haupt.ComboTabellenauswahl.SelectedItem = "als 2 speichern"
                       Assert.Equal("ARTIKEL,VORGANG", Microsoft.Win32.Registry.GetValue(Einstellungen & "DEMO", "AUSWAHL2", ""))
                       Assert.Equal("", Haupt.ComboTabellenauswahl.Text)
@@ -133,7 +133,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Datenbank_anlegen_legt_je_Haupttabelle_eine_Datei_an_und_lässt_vorhandene_stehen()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", False)
+                      Dim Haupt = Bereit(False)
                       Dim Ordner = Haupt.TxtDBSQLite.Text
                       Haupt.TxtDBSQLite.Text = Path.Combine(Ordner, "fehlt")
                       Haupt.Cmd2_DatenbankAnlegen.PerformClick()
@@ -152,7 +152,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Tabellen_anlegen_legt_Tabellen_SEL_VK_Beschreibungen_und_Indizes_an()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", True)
+                      Dim Haupt = Bereit(True)
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Assert.Equal("Keine Datenbanktabelle ausgewählt.", AlleMeldungen)
                       Assert.False(Haupt.Cmd4_FelderAnlegen.Enabled)
@@ -186,7 +186,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Felder_anlegen_legt_Spalten_Beschreibungen_Indizes_und_Akquiselisten_an()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", True, "Artikel", "Dokumente", "Vorgang")
+                      Dim Haupt = Bereit(True, "Artikel", "Dokumente", "Vorgang")
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Haupt.Cmd4_FelderAnlegen.PerformClick()
                       Dim Artikel = Path.Combine(Haupt.TxtDBSQLite.Text, "ARTIKEL.SQLITE")
@@ -275,7 +275,7 @@ Public Class HauptfensterTests
     <Fact>
     Public Sub Tabellen_und_Felder_ein_zweites_Mal_anlegen_fügt_nichts_doppelt_hinzu()
         Ausführen(Sub()
-                      Dim Haupt = Bereit("DEMO", True, "Artikel", "Vorgang")
+                      Dim Haupt = Bereit(True, "Artikel", "Vorgang")
                       Dim Stand = Function() String.Join(vbLf, {"ARTIKEL", "VORGANG"}.Select(Function(t) Path.Combine(Haupt.TxtDBSQLite.Text, t & ".SQLITE")).SelectMany(
                                       Function(d) Lesen(d, "select type || name || sql from sqlite_master").Concat(Lesen(d, "select TABELLE || FELD || KOMMENTAR || FELDTYP || FELDLAENGE from CS_FELDBEZEICHNUNGEN"))))
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
