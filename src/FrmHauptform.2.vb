@@ -53,8 +53,7 @@ Partial Public Class FrmHauptform
 
             ' Names without a backslash are base tables and get their own file; a name such as
             ' "ARTIKEL\ANR" goes into the parent's file ARTIKEL.SQLITE as table ARTIKEL_ANR.
-            ' SQLITEDBExists is True only for base tables and gates the description and price
-            ' tables below.
+            ' SQLITEDBExists is True only for base tables and gates the price tables below.
             If ICH1.Contains("\") = False Then
                 SQLiteDatabase = TxtDBSQLite.Text & "\" & ICH1 & ".SQLITE"
                 SQLITEDBExists = True
@@ -87,19 +86,15 @@ Partial Public Class FrmHauptform
             Protokoll.WriteEntry(Tab, EventLogEntryType.Information)
 
             'Bevor wir irgendwas anderes anlegen die Feldbezeichnungstabelle anlegen
-            If SQLITEDBExists = True Then
-
-                ' The description table must exist before the inserts further down. Child entries
-                ' write into the parent's file, so they rely on the parent entry having created it
-                ' there.
-                Call SQLiteCreateTable("CS_FELDBEZEICHNUNGEN", "CSID", Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "TABELLE", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELD", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "KOMMENTAR", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDTYP", SQLiteFeldtypen.TEXT, True, 0, Nothing)
-                Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDLAENGE", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
-
-            End If
+            ' The description table must exist before the inserts further down. Child entries write
+            ' into the parent's file and may come before the parent (the checked set keeps no
+            ' order), so every entry makes sure of it.
+            Call SQLiteCreateTable("CS_FELDBEZEICHNUNGEN", "CSID", Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "TABELLE", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELD", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "KOMMENTAR", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDTYP", SQLiteFeldtypen.TEXT, True, 0, Nothing)
+            Call SQLiteCreateTableField("CS_FELDBEZEICHNUNGEN", "FELDLAENGE", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
             ''''''''''''''''''''''''' Basistabelle anlegen  ,
             Protokoll.WriteEntry("Tabelle: " & Tab & " wird angelegt.", EventLogEntryType.Information)
@@ -134,17 +129,23 @@ Partial Public Class FrmHauptform
             End If
 
             'CSParentID = Possible Table und Parent Table - auch wenn wir hier keine Hauptdatei haben, bleiben wir bei der Bezeichnung der Feature OO-Node-Struktur
-            Call SQLiteCreateTableField(Tab, "CSPARENTID", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
+            ' The description is written only with the new column, so running this step again adds
+            ' no second row.
+            If Not SQLiteCheckIfFieldExists(Tab, "CSPARENTID", Nothing) Then
+                Call SQLiteCreateTableField(Tab, "CSPARENTID", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
-            SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE, FELD, KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSPARENTID','CS ID der uebergeordneten Tabelle','INTEGER',0)"
-            Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+                SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE, FELD, KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSPARENTID','CS ID der uebergeordneten Tabelle','INTEGER',0)"
+                Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+            End If
 
             'Damit eine Unterabfrage funktioniert ist es notwendig (wie wir bei der ANR im Artikel gesehen haben), den Wert CSIDFORCHILD an die ANR weiterzugeben
             '(später auch OWNRExcalculation in der ERP-Tabelle)
-            Call SQLiteCreateTableField(Tab, "CSIDFORCHILD", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
+            If Not SQLiteCheckIfFieldExists(Tab, "CSIDFORCHILD", Nothing) Then
+                Call SQLiteCreateTableField(Tab, "CSIDFORCHILD", SQLiteFeldtypen.INTEGER, True, 0, Nothing)
 
-            SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSIDFORCHILD','CS ID fuer untergrordnete nested Tabelle','INTEGER',0)"
-            Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+                SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR,FELDTYP,FELDLAENGE) values ('" & Tab.ToUpper & "','CSIDFORCHILD','CS ID fuer untergrordnete nested Tabelle','INTEGER',0)"
+                Call SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
+            End If
 
             GlobaleIndexNummerierung = GlobaleIndexNummerierung + 1
             ' The existence check with True looks for the suffix, matching the like
