@@ -1,0 +1,70 @@
+Imports System.Data.SQLite
+
+''' <summary>The join job: "Join Tabellen" merges the per-table files made by steps 2–4 into one file per client.</summary>
+Public Class JoinTests
+
+    Private Shared Function Werte(Datei As String, SQL As String) As List(Of String)
+        Dim Liste As New List(Of String)
+        Using Verbindung As New SQLiteConnection("Data Source=" & Datei & ";Pooling=False")
+            Verbindung.Open()
+            Using Befehl As New SQLiteCommand(SQL, Verbindung), Leser = Befehl.ExecuteReader
+                While Leser.Read
+                    Liste.Add(Convert.ToString(Leser(0)))
+                End While
+            End Using
+        End Using
+        Return Liste
+    End Function
+
+    <Fact>
+    Public Sub Join_führt_die_Tabellendateien_des_Mandanten_zusammen()
+        Dim Ordner = NeuerOrdner()
+        Dim Ziel = Path.Combine(Ordner, "DEMO.SQLITE")
+        Ausführen(Sub()
+                      Meldungen.Clear()
+                      Dim Haupt = Hauptfenster("DEMO")
+                      Haupt.TxtDBSQLite.Text = Ordner
+                      Haupt.TxtTempDokOrdner.Text = NeuerOrdner()
+                      Haupt.Cmd1_Auslesen.PerformClick()
+                      Haupt.CmdTVHakenAlle.PerformClick()
+                      Haupt.Cmd2_DatenbankAnlegen.PerformClick()
+                      Haupt.Cmd3_TabellenAnlegen.PerformClick()
+                      Haupt.Cmd4_FelderAnlegen.PerformClick()
+                      File.WriteAllText(Ziel, "alt")
+                      Haupt.Cmd_JoinTabellen.PerformClick()
+                      Assert.Equal("Join fertig", Haupt.LblPBarFortschritt.Text)
+                  End Sub)
+        Assert.DoesNotContain(".SQLITE", AlleMeldungen)
+
+        Dim Quellen = {"ARTIKEL", "ADRESSEN", "VORGANG", "BILDER", "DOKUMENTE"}
+        Dim Tabellen = Werte(Ziel, "select name from sqlite_master where type='table'")
+        Dim Indizes = Werte(Ziel, "select name from sqlite_master where type='index' and name<>'TABELLEFELDCSID'")
+        Dim Anzahl = 0, AnzahlIndizes = 0
+        For Each Quelle In Quellen
+            Dim Datei = Path.Combine(Ordner, Quelle & ".SQLITE")
+            For Each Tabelle In Werte(Datei, "select name from sqlite_master where type='table' and name<>'sqlite_sequence'")
+                Assert.Contains(If(Tabelle = "CS_FELDBEZEICHNUNGEN", Quelle & "_FELDBEZEICHNUNGEN", Tabelle), Tabellen)
+            Next
+            Anzahl += Werte(Datei, "select count(*) from CS_FELDBEZEICHNUNGEN").Single
+            AnzahlIndizes += Werte(Datei, "select count(*) from sqlite_master where type='index'").Single
+        Next
+        Assert.DoesNotContain("CS_FELDBEZEICHNUNGEN", Tabellen)
+        Assert.Contains("VORGANG_POSITION", Tabellen)
+        Assert.Contains("ARTNR", Werte(Ziel, "select name from pragma_table_info('ARTIKEL')"))
+        Assert.Equal(Enumerable.Range(1, AnzahlIndizes).Select(Function(i) "IDX" & i), Indizes.Select(Function(i) i.Substring(0, i.IndexOf("_"))).OrderBy(Function(i) CInt(i.Substring(3))))
+        Assert.Contains("IDX1_CSID", Indizes)
+        Assert.Equal(Enumerable.Range(1, Anzahl).Select(Function(i) i.ToString), Werte(Ziel, "select CSID from '1_ALLE_FELDBEZEICHNUNGEN' order by CSID"))
+        Assert.Equal("CSPARENTID", Werte(Ziel, "select FELD from '1_ALLE_FELDBEZEICHNUNGEN' where TABELLE='ADRESSEN' order by CSID").First)
+
+        ' Without a client in the label nothing is merged.
+        File.Delete(Ziel)
+        Ausführen(Sub()
+                      Dim Haupt = My.MyProject.Forms.FrmHauptform
+                      Haupt.LblMandant.Text = "DEMO"
+                      Haupt.Cmd_JoinTabellen.PerformClick()
+                  End Sub)
+        Assert.False(File.Exists(Ziel))
+        Dim Protokolldatei = New DirectoryInfo(Path.Combine(CommonAppDataFolder, "Protokoll")).GetFiles("*.txt").OrderBy(Function(f) f.LastWriteTime).Last
+        Assert.Contains("Bearbeitet wird Dateiname: VORGANG", File.ReadAllText(Protokolldatei.FullName))
+    End Sub
+End Class
