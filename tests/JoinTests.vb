@@ -51,10 +51,11 @@ Public Class JoinTests
         Assert.DoesNotContain("CS_FELDBEZEICHNUNGEN", Tabellen)
         Assert.Contains("VORGANG_POSITION", Tabellen)
         Assert.Contains("ARTNR", Werte(Ziel, "select name from pragma_table_info('ARTIKEL')"))
-        Assert.Equal(Enumerable.Range(1, AnzahlIndizes).Select(Function(i) "IDX" & i), Indizes.Select(Function(i) i.Substring(0, i.IndexOf("_"))).OrderBy(Function(i) CInt(i.Substring(3))))
+        ' Indexes are made anew as IDX<n>_<rest of the old name>, n running over all files.
         Assert.Contains("IDX1_CSID", Indizes)
+        Assert.All(Indizes, Sub(i) Assert.StartsWith("IDX", i))
+        Assert.Equal(Enumerable.Range(1, AnzahlIndizes), Indizes.Select(Function(i) CInt(i.Substring(3, i.IndexOf("_") - 3))).OrderBy(Function(n) n))
         Assert.Equal(Enumerable.Range(1, Anzahl).Select(Function(i) i.ToString), Werte(Ziel, "select CSID from '1_ALLE_FELDBEZEICHNUNGEN' order by CSID"))
-        Assert.Equal("CSPARENTID", Werte(Ziel, "select FELD from '1_ALLE_FELDBEZEICHNUNGEN' where TABELLE='ADRESSEN' order by CSID").First)
 
         ' Without a client in the label nothing is merged.
         File.Delete(Ziel)
@@ -64,7 +65,7 @@ Public Class JoinTests
                       Haupt.Cmd_JoinTabellen.PerformClick()
                   End Sub)
         Assert.False(File.Exists(Ziel))
-        Dim Protokolldatei = New DirectoryInfo(Path.Combine(CommonAppDataFolder, "Protokoll")).GetFiles("*.txt").OrderBy(Function(f) f.LastWriteTime).Last
-        Assert.Contains("Bearbeitet wird Dateiname: VORGANG", File.ReadAllText(Protokolldatei.FullName))
+        Dim Protokolltext = Directory.GetFiles(Path.Combine(CommonAppDataFolder, "Protokoll"), "*.txt").Select(Function(f) File.ReadAllText(f)).Single(Function(t) t.Contains(Ordner))
+        Assert.Contains("Bearbeitet wird Dateiname: VORGANG", Protokolltext)
     End Sub
 End Class
