@@ -183,11 +183,13 @@ Public Class FrmEinstReorgSQLite
                 End If
                 ' Each column is renamed for display as Name(Type), with the MaxLength added for
                 ' strings. For example, Id as Int64 becomes "Id(Int64)" and Name as a string of 50
-                ' becomes "Name(String 50)".
+                ' becomes "Name(String 50)". Fill leaves MaxLength at -1, so the lengths come from
+                ' the query's schema.
+                Dim schema As DataTable = SQLiteDataAdapter(999).FillSchema(New DataTable, SchemaType.Source)
                 For Each columnItem As DataColumn In SQLiteDataset.Tables(tablename).Columns
                     columnType = columnItem.DataType.ToString
                     columnType = Replace(columnType, "System.", "")
-                    maxlength = columnItem.MaxLength
+                    maxlength = If(schema.Columns(columnItem.ColumnName), columnItem).MaxLength
 
                     columnName = columnItem.ColumnName & "("
                     columnName += columnType

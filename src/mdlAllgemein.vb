@@ -207,14 +207,17 @@ Module mdlAllgemein
 
     Public Function ExportDataSet2CSV(Daten As DataSet, Tabellenname As String, Trennzeichen As String,
                                       Dateiname As String, MitKopfzeile As Boolean) As Boolean
+        ' Ein Wert mit Trennzeichen, Anführungszeichen oder Zeilenumbruch steht in Anführungszeichen
+        ' (darin verdoppelt), damit er ein Feld bleibt: a;b wird "a;b".
+        Dim Feld As Func(Of String, String) = Function(Wert) If(Wert.IndexOfAny((Trennzeichen & """" & vbCrLf).ToCharArray) < 0, Wert, """" & Wert.Replace("""", """""") & """")
         Try
             Dim Tabelle As DataTable = Daten.Tables(Tabellenname)
             Using Schreiber As New StreamWriter(Dateiname, False, Text.Encoding.UTF8)
                 If MitKopfzeile Then
-                    Schreiber.WriteLine(String.Join(Trennzeichen, Tabelle.Columns.Cast(Of DataColumn).Select(Function(Spalte) Spalte.ColumnName)))
+                    Schreiber.WriteLine(String.Join(Trennzeichen, Tabelle.Columns.Cast(Of DataColumn).Select(Function(Spalte) Feld(Spalte.ColumnName))))
                 End If
                 For Each Zeile As DataRow In Tabelle.Rows
-                    Schreiber.WriteLine(String.Join(Trennzeichen, Zeile.ItemArray.Select(Function(Wert) StringNOTDBNull(Wert))))
+                    Schreiber.WriteLine(String.Join(Trennzeichen, Zeile.ItemArray.Select(Function(Wert) Feld(StringNOTDBNull(Wert)))))
                 Next
             End Using
             Return True
