@@ -337,6 +337,7 @@ Partial Public Class FrmHauptform
             While ParentDATENDataset.Eof = False
 
                 StatusZählerAnzahlEinträgeInZielDatei = StatusZählerAnzahlEinträgeInZielDatei + 1
+                BadDBKey = False
 
                 Try
                     ' If a record cannot be read, it is not inserted and its nested tables are

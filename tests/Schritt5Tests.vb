@@ -94,4 +94,49 @@ Public Class Schritt5Tests
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
+
+    <Fact>
+    Public Sub Zweiter_Lauf_überspringt_Unverändertes_ersetzt_Geändertes_und_liest_ab_LtzAend()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Artikel", "Vorgang"})
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Dim CSID = Function(Datei As String, ID As Integer) Wert(Haupt, Datei, "SELECT CSID FROM " & Datei & " WHERE ID = " & ID)
+                      Dim Vorher = {CSID("ARTIKEL", 2), CSID("ARTIKEL", 3), CSID("VORGANG", 1), CSID("VORGANG", 2)}
+                      BüroPlusÄndern(Sub(Mandant)
+                                         ' newer than the stored LtzAend: read and replaced
+                                         Dim Papier = Satz(Mandant, "Artikel", 3)
+                                         Papier.<LtzAend>.Value = "2024-07-01T09:00:00"
+                                         Papier.<KuBez1>.Value = "Recyclingpapier A4"
+                                         Papier.<Sel2>.Value = "Recycling"
+                                         Papier.<VK0.Preis>.Value = "3.99"
+                                         ' changed, but older than the newest stored LtzAend minus 5 minutes
+                                         Dim Kuli = Satz(Mandant, "Artikel", 1)
+                                         Kuli.<LtzAend>.Value = "2024-06-01T00:00:00"
+                                         Kuli.<KuBez1>.Value = "Kugelschreiber rot"
+                                         ' AendDat newer, one position more; Vorgang 1 before it stays
+                                         Dim Beleg = Satz(Mandant, "Vorgang", 2)
+                                         Beleg.<AendDat>.Value = "2024-07-02T10:00:00"
+                                         Beleg.<Position>.Single.Add(New XElement("Datensatz", New XElement("PosNr", 2), New XElement("ArtNr", "1001"), New XElement("Menge", 5), New XElement("EPreis", 0.99)))
+                                     End Sub)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      Assert.Contains("wird ausgelesen ab Uhrzeit: " & #6/11/2024 8:25:00 AM#.ToString, Protokolltext)
+                      Assert.Equal("Kugelschreiber blau|Heftgerät Metall|Recyclingpapier A4", Wert(Haupt, "ARTIKEL", "SELECT group_concat(KUBEZ1, '|') FROM (SELECT KUBEZ1 FROM ARTIKEL ORDER BY ID)"))
+                      Assert.Equal(Vorher(0), CSID("ARTIKEL", 2))
+                      Assert.NotEqual(Vorher(1), CSID("ARTIKEL", 3))
+                      Assert.Equal("3|Recycling|3|3.99", Wert(Haupt, "ARTIKEL", "SELECT (SELECT count(*) FROM ARTIKELSEL) || '|' || S.SEL2 || '|' || (SELECT count(*) FROM ARTIKELVK0) || '|' || V.VK0_PREIS FROM ARTIKEL A JOIN ARTIKELSEL S ON S.CSID = A.CSID JOIN ARTIKELVK0 V ON V.CSID = A.CSID WHERE A.ID = 3"))
+                      Assert.Equal("Artikel (3 BP Datensätze | davon eingelesen: 3)", Knoten(Haupt, "Artikel").Text)
+
+                      Assert.Equal(Vorher(2), CSID("VORGANG", 1))
+                      Assert.NotEqual(Vorher(3), CSID("VORGANG", 2))
+                      Assert.Equal("1:1002,2:1001", Wert(Haupt, "VORGANG", "SELECT group_concat(POSNR || ':' || ARTNR) FROM VORGANG_POSITION P JOIN VORGANG V ON P.CSPARENTID = V.CSIDFORCHILD WHERE V.ID = 2"))
+
+                      ' "LtzAend nicht berücksichtigen" reads all and still skips the unchanged
+                      Haupt.ChkOptionOhneLtzAend.Checked = True
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Assert.Equal("Kugelschreiber rot", Wert(Haupt, "ARTIKEL", "SELECT KUBEZ1 FROM ARTIKEL WHERE ID = 1"))
+                      Assert.Equal(Vorher(0), CSID("ARTIKEL", 2))
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
 End Class
