@@ -139,4 +139,34 @@ Public Class Schritt5Tests
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
+
+    <Fact>
+    Public Sub Tabellen_ohne_Datum_werden_neu_gelesen_Sondertabellen_nur_erweitert()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Vorgang", "Lagerbuch"},
+                                              Sub(Mandant)
+                                                  Tabelle(Mandant, "Vorgang").Elements("Feld").Single(Function(f) f.@Name = "AendDat").Remove()
+                                                  Tabelle(Mandant, "Vorgang").Descendants("AendDat").Remove()
+                                                  Mandant.Add(XElement.Parse("<Tabelle Name='Lagerbuch'><Feld Name='ID' Typ='AutoInc'/><Feld Name='Menge' Typ='Double'/>" &
+                                                                             "<Datensatz><ID>1</ID><Menge>100</Menge></Datensatz><Datensatz><ID>2</ID><Menge>-6</Menge></Datensatz></Tabelle>"))
+                                              End Sub)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Dim Vorgänge = Wert(Haupt, "VORGANG", "SELECT group_concat(CSID) FROM VORGANG")
+                      BüroPlusÄndern(Sub(Mandant)
+                                         Satz(Mandant, "Vorgang", 1).<Position>.<Datensatz>.First.<Menge>.Value = "40"
+                                         Satz(Mandant, "Lagerbuch", 1).<Menge>.Value = "90"
+                                         Tabelle(Mandant, "Lagerbuch").Add(XElement.Parse("<Datensatz><ID>3</ID><Menge>12</Menge></Datensatz>"))
+                                     End Sub)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      ' emptied with its nested table and read again
+                      Assert.NotEqual(Vorgänge, Wert(Haupt, "VORGANG", "SELECT group_concat(CSID) FROM VORGANG"))
+                      Assert.Equal(2L, Wert(Haupt, "VORGANG", "SELECT count(*) FROM VORGANG"))
+                      Assert.Equal("1001:40.0,1002:6.0,1002:1.0", Wert(Haupt, "VORGANG", "SELECT group_concat(ARTNR || ':' || MENGE) FROM (SELECT * FROM VORGANG_POSITION ORDER BY CSID)"))
+                      ' append-only: known IDs stay as they are, new ones are added
+                      Assert.Equal("1:100.0,2:-6.0,3:12.0", Wert(Haupt, "LAGERBUCH", "SELECT group_concat(ID || ':' || MENGE) FROM (SELECT * FROM LAGERBUCH ORDER BY ID)"))
+                      Assert.Contains("Sondertabelle: LAGERBUCH wird nicht zunächst geleert", Protokolltext)
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
 End Class
