@@ -169,4 +169,27 @@ Public Class Schritt5Tests
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
+
+    <Fact>
+    Public Sub Spiegeln_löscht_was_es_in_büro_plus_nicht_mehr_gibt()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Artikel", "Vorgang"})
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Dim Kuli = Wert(Haupt, "ARTIKEL", "SELECT CSID FROM ARTIKEL WHERE ID = 1")
+                      BüroPlusÄndern(Sub(Mandant)
+                                         Satz(Mandant, "Artikel", 1).Remove()
+                                         Satz(Mandant, "Vorgang", 1).Remove()
+                                     End Sub)
+                      Haupt.ChkOptionMirror.Checked = True
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      Assert.Equal("2,3", Wert(Haupt, "ARTIKEL", "SELECT group_concat(ID) FROM (SELECT ID FROM ARTIKEL ORDER BY ID)"))
+                      Assert.Equal(0L, Wert(Haupt, "ARTIKEL", "SELECT (SELECT count(*) FROM ARTIKELSEL WHERE CSID = " & Kuli & ") + (SELECT count(*) FROM ARTIKELVK0 WHERE CSID = " & Kuli & ") + (SELECT count(*) FROM ARTIKELVK1 WHERE CSID = " & Kuli & ")"))
+                      Assert.Equal(2L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKELSEL"))
+                      Assert.Equal("2", Wert(Haupt, "VORGANG", "SELECT group_concat(ID) FROM VORGANG"))
+                      Assert.Equal("1002", Wert(Haupt, "VORGANG", "SELECT group_concat(ARTNR) FROM VORGANG_POSITION"))
+                      Assert.Equal("Artikel (2 BP Datensätze | davon eingelesen: 2)", Knoten(Haupt, "Artikel").Text)
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
 End Class
