@@ -192,4 +192,37 @@ Public Class Schritt5Tests
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
+
+    <Fact>
+    Public Sub Ohne_Lizenz_oder_Tempordner_nichts_als_Demo_wenig()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Artikel", "Vorgang"})
+                      CSProgrammLizenz.LizenzIstGueltig = False
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Assert.StartsWith("Es konnte keine Programmlizenz gefunden werden.", AlleMeldungen)
+
+                      CSProgrammLizenz.LizenzIstGueltig = True
+                      Meldungen.Clear()
+                      Haupt.TxtTempDokOrdner.Text = Path.Combine(Haupt.TxtTempDokOrdner.Text, "fehlt")
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Assert.Equal("Den Ordner wo die temporären Daten liegen soll gibt es nicht.", AlleMeldungen)
+                      Assert.Equal("ABBRUCH", Haupt.LblPBarFortschritt.Text)
+                      Assert.Equal(Drawing.Color.Orange, Haupt.Cmd5_DatenAuslesen.BackColor)
+                      Assert.Equal(0L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
+
+                      ' demo: a tenth of the records (rounded), at least the first one
+                      CSProgrammLizenz.IST_DEMOVERSION = True
+                      Meldungen.Clear()
+                      Haupt.TxtTempDokOrdner.Text = Path.GetDirectoryName(Haupt.TxtTempDokOrdner.Text)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Assert.Equal("DEMO:fertig", Haupt.LblPBarFortschritt.Text)
+                      Assert.Equal(1L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
+                      Assert.Equal(1L, Wert(Haupt, "VORGANG", "SELECT count(*) FROM VORGANG"))
+                      Assert.True(Knoten(Haupt, "Artikel").NodeFont.Bold)
+                      Assert.Contains("In der Demo Version werden nur wenige Datensätze", Protokolltext)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+                      Assert.Contains("Sie verwenden eine DEMO Version - in der Tabelle 'Artikel' sind bereits etliche Datensätze ausgelesen", AlleMeldungen)
+                      Assert.Equal(1L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
+                  End Sub)
+    End Sub
 End Class
