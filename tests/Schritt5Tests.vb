@@ -225,4 +225,30 @@ Public Class Schritt5Tests
                       Assert.Equal(1L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
                   End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Dokumente_und_verlinkte_Bilder_kommen_mit_Inhalt()
+        Dim Logo As Byte() = Nothing
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Artikel", "Dokumente"},
+                                              Sub(Mandant)
+                                                  Logo = Convert.FromBase64String(Tabelle(Mandant, "Bilder").<Datensatz>.Last.<Bild>.Value)
+                                                  Dim Datei = Path.Combine(NeuerOrdner(), "logo.png")
+                                                  File.WriteAllBytes(Datei, Logo)
+                                                  Satz(Mandant, "Artikel", 3).Add(New XElement("Bild", New XAttribute("Link", Datei)))
+                                                  Mandant.Add(XElement.Parse("<Tabelle Name='Mandant' Bereich='MAND'><Feld Name='MandNr' Typ='UnicodeString'/><Datensatz><MandNr>DEMO</MandNr></Datensatz></Tabelle>"))
+                                                  Tabelle(Mandant, "Dokumente").Add(
+                                                      XElement.Parse("<Datensatz><ID>4</ID><DBBkzBez>MAND</DBBkzBez><DSInfo>Briefbogen</DSInfo><Ext>.txt</Ext><LtzAend>2024-07-01T08:00:00</LtzAend><Dokument>" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Briefbogen")) & "</Dokument></Datensatz>"),
+                                                      XElement.Parse("<Datensatz><ID>5</ID><DBBkzBez>ART</DBBkzBez><Nr>9999</Nr><IxName>Nr</IxName><DSInfo>Altes Datenblatt</DSInfo><Ext>.txt</Ext><LtzAend>2024-07-01T08:00:00</LtzAend><Dokument>QQ==</Dokument></Datensatz>"))
+                                              End Sub)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      Assert.Equal("1:Datenblatt Kugelschreiber 1001|2:Rahmenvertrag mit Schreibwaren Huber KG|3:Auftragsbestaetigung AU-2024-0001|4:Briefbogen|5:",
+                                   Wert(Haupt, "DOKUMENTE", "SELECT group_concat(ID || ':' || ifnull(substr(CAST(CSDATA AS TEXT), 1, instr(CAST(CSDATA AS TEXT) || char(10), char(10)) - 1), ''), '|') FROM (SELECT * FROM DOKUMENTE ORDER BY ID)"))
+                      Assert.Contains("Zum Dokument: Altes Datenblatt wurde der Artikel: 9999 nicht gefunden", Protokolltext)
+                      Assert.Equal(Logo, Wert(Haupt, "ARTIKEL", "SELECT BILD FROM ARTIKEL WHERE ID = 3"))
+                      Assert.Empty(Directory.GetFiles(Haupt.TxtTempDokOrdner.Text))
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
 End Class
