@@ -195,10 +195,10 @@ Partial Public Class FrmHauptform
 
                 ' RunWorkerAsync throws if the worker is still busy, so each table waits here
                 ' before the next one starts. DoEvents keeps the form responsive so the cancel
-                ' button can set Abbruch_Geklickt. The wait also ends on that flag without waiting
-                ' for the worker to finish.
+                ' button can set Abbruch_Geklickt; after a cancel the worker stops after the
+                ' current record, and the wait ends then.
                 .RunWorkerAsync(Aufrufparameter)
-                While BGW6_SQLiteDatenAuslesen.IsBusy = True And Abbruch_Geklickt = False
+                While BGW6_SQLiteDatenAuslesen.IsBusy = True
                     System.Windows.Forms.Application.DoEvents()
                 End While
 

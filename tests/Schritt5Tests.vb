@@ -26,6 +26,7 @@ Public Class Schritt5Tests
         Haupt.Cmd3_TabellenAnlegen.PerformClick()
         Haupt.Cmd4_FelderAnlegen.PerformClick()
         Meldungen.Clear()
+        ProtokollAnfang = Protokolltext.Length
         Return Haupt
     End Function
 
@@ -62,8 +63,12 @@ Public Class Schritt5Tests
         Return Haupt.TVBPTabellen.Nodes.Cast(Of TreeNode).First(Function(k) k.Text.StartsWith(Name & " "))
     End Function
 
-    Private Shared Function Protokolltext() As String
-        Return File.ReadAllText(CStr(GetType(Protokolldatei).GetField("Dateiname", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Protokoll)))
+    Private Shared ProtokollAnfang As Integer
+
+    ''' <summary>The log; Neu: only what was written since the end of Vorbereiten.</summary>
+    Private Shared Function Protokolltext(Optional Neu As Boolean = False) As String
+        Dim Text = File.ReadAllText(CStr(GetType(Protokolldatei).GetField("Dateiname", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Protokoll)))
+        Return If(Neu, Text.Substring(ProtokollAnfang), Text)
     End Function
 
     <Fact>
@@ -90,7 +95,7 @@ Public Class Schritt5Tests
                       Assert.False(Knoten(Haupt, "Vorgang").NodeFont.Bold)
                       Assert.Equal("fertig", Haupt.LblPBarFortschritt.Text)
                       Assert.Equal(Drawing.Color.LightGreen, Haupt.Cmd5_DatenAuslesen.BackColor)
-                      Assert.Contains("Tabelle: 'Vorgang' fertig ausgelesen.", Protokolltext)
+                      Assert.Contains("Tabelle: 'Vorgang' fertig ausgelesen.", Protokolltext(True))
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
@@ -120,7 +125,7 @@ Public Class Schritt5Tests
                                      End Sub)
                       Haupt.Cmd5_DatenAuslesen.PerformClick()
 
-                      Assert.Contains("wird ausgelesen ab Uhrzeit: " & #6/11/2024 8:25:00 AM#.ToString, Protokolltext)
+                      Assert.Contains("wird ausgelesen ab Uhrzeit: " & #6/11/2024 8:25:00 AM#.ToString, Protokolltext(True))
                       Assert.Equal("Kugelschreiber blau|Heftgerät Metall|Recyclingpapier A4", Wert(Haupt, "ARTIKEL", "SELECT group_concat(KUBEZ1, '|') FROM (SELECT KUBEZ1 FROM ARTIKEL ORDER BY ID)"))
                       Assert.Equal(Vorher(0), CSID("ARTIKEL", 2))
                       Assert.NotEqual(Vorher(1), CSID("ARTIKEL", 3))
@@ -165,7 +170,7 @@ Public Class Schritt5Tests
                       Assert.Equal("1001:40.0,1002:6.0,1002:1.0", Wert(Haupt, "VORGANG", "SELECT group_concat(ARTNR || ':' || MENGE) FROM (SELECT * FROM VORGANG_POSITION ORDER BY CSID)"))
                       ' append-only: known IDs stay as they are, new ones are added
                       Assert.Equal("1:100.0,2:-6.0,3:12.0", Wert(Haupt, "LAGERBUCH", "SELECT group_concat(ID || ':' || MENGE) FROM (SELECT * FROM LAGERBUCH ORDER BY ID)"))
-                      Assert.Contains("Sondertabelle: LAGERBUCH wird nicht zunächst geleert", Protokolltext)
+                      Assert.Contains("Sondertabelle: LAGERBUCH wird nicht zunächst geleert", Protokolltext(True))
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
@@ -219,7 +224,7 @@ Public Class Schritt5Tests
                       Assert.Equal(1L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
                       Assert.Equal(1L, Wert(Haupt, "VORGANG", "SELECT count(*) FROM VORGANG"))
                       Assert.True(Knoten(Haupt, "Artikel").NodeFont.Bold)
-                      Assert.Contains("In der Demo Version werden nur wenige Datensätze", Protokolltext)
+                      Assert.Contains("In der Demo Version werden nur wenige Datensätze", Protokolltext(True))
                       Haupt.Cmd5_DatenAuslesen.PerformClick()
                       Assert.Contains("Sie verwenden eine DEMO Version - in der Tabelle 'Artikel' sind bereits etliche Datensätze ausgelesen", AlleMeldungen)
                       Assert.Equal(1L, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
@@ -245,9 +250,39 @@ Public Class Schritt5Tests
 
                       Assert.Equal("1:Datenblatt Kugelschreiber 1001|2:Rahmenvertrag mit Schreibwaren Huber KG|3:Auftragsbestaetigung AU-2024-0001|4:Briefbogen|5:",
                                    Wert(Haupt, "DOKUMENTE", "SELECT group_concat(ID || ':' || ifnull(substr(CAST(CSDATA AS TEXT), 1, instr(CAST(CSDATA AS TEXT) || char(10), char(10)) - 1), ''), '|') FROM (SELECT * FROM DOKUMENTE ORDER BY ID)"))
-                      Assert.Contains("Zum Dokument: Altes Datenblatt wurde der Artikel: 9999 nicht gefunden", Protokolltext)
+                      Assert.Contains("Zum Dokument: Altes Datenblatt wurde der Artikel: 9999 nicht gefunden", Protokolltext(True))
                       Assert.Equal(Logo, Wert(Haupt, "ARTIKEL", "SELECT BILD FROM ARTIKEL WHERE ID = 3"))
                       Assert.Empty(Directory.GetFiles(Haupt.TxtTempDokOrdner.Text))
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
+
+    <Fact>
+    Public Sub Abbruch_hält_zwischen_zwei_Datensätzen_an()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Artikel", "Adressen"},
+                                              Sub(Mandant)
+                                                  For ID = 4 To 300
+                                                      Tabelle(Mandant, "Artikel").Add(XElement.Parse("<Datensatz><ID>" & ID & "</ID><LtzAend>2024-01-01T00:00:00</LtzAend><Sel1>rot</Sel1></Datensatz>"))
+                                                  Next
+                                              End Sub)
+                      Dim Fortschritte = 0
+                      AddHandler Haupt.BGW6_SQLiteDatenAuslesen.ProgressChanged, Sub()
+                                                                                     Fortschritte += 1
+                                                                                     If Fortschritte = 10 Then Haupt.CmdAbbruch.PerformClick()
+                                                                                 End Sub
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      Assert.False(Haupt.BGW6_SQLiteDatenAuslesen.IsBusy)
+                      Dim Gelesen = CLng(Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKEL"))
+                      Assert.InRange(Gelesen, 5L, 250L)
+                      Assert.Equal(Gelesen, Wert(Haupt, "ARTIKEL", "SELECT count(*) FROM ARTIKELSEL"))
+                      Assert.Equal("Artikel (300 BP Datensätze | davon eingelesen: " & Gelesen & ")", Knoten(Haupt, "Artikel").Text)
+                      Assert.True(Knoten(Haupt, "Artikel").NodeFont.Bold)
+                      Assert.Equal("ABBRUCH", Haupt.LblPBarFortschritt.Text)
+                      Assert.Equal(Drawing.Color.Orange, Haupt.Cmd5_DatenAuslesen.BackColor)
+                      Assert.DoesNotContain("fertig ausgelesen", Protokolltext(True))
+                      Assert.Equal(0L, Wert(Haupt, "ADRESSEN", "SELECT count(*) FROM ADRESSEN"))
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
