@@ -23,7 +23,6 @@ Module mdlAllgemein
 
     Public Enum BGW_Status
         AUS = 0
-        AN = 1
     End Enum
 
     Public Enum BGWProgressArt
