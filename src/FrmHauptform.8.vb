@@ -48,7 +48,9 @@ Partial Public Class FrmHauptform
 
         Try
             ' An existing target is removed so the merge always starts empty. A missing file is
-            ' not an error for File.Delete.
+            ' not an error for File.Delete. Closed pooled connections still hold their files,
+            ' so the pools are cleared first; else a new connection gets the old file back.
+            SQLiteConnection.ClearAllPools()
             File.Delete(AktuellePfadDatenbank & Mandant & ".SQLITE")
         Catch ex As Exception
             Meldung = "Die Ziel-Datenbankdatei: " & Mandant & ".SQLITE konnte nicht gelöscht werden: " & ex.Message

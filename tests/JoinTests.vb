@@ -57,6 +57,15 @@ Public Class JoinTests
         Assert.Equal(Enumerable.Range(1, AnzahlIndizes), Indizes.Select(Function(i) CInt(i.Substring(3, i.IndexOf("_") - 3))).OrderBy(Function(n) n))
         Assert.Equal(Enumerable.Range(1, Anzahl).Select(Function(i) i.ToString), Werte(Ziel, "select CSID from '1_ALLE_FELDBEZEICHNUNGEN' order by CSID"))
 
+        ' A second join in the same session replaces the file with a full new one.
+        Ausführen(Sub()
+                      Dim Haupt = My.MyProject.Forms.FrmHauptform
+                      Haupt.Cmd_JoinTabellen.PerformClick()
+                      Assert.Equal("Join fertig", Haupt.LblPBarFortschritt.Text)
+                  End Sub)
+        Assert.Equal(Tabellen, Werte(Ziel, "select name from sqlite_master where type='table'"))
+        Assert.Equal(Anzahl.ToString, Werte(Ziel, "select count(*) from '1_ALLE_FELDBEZEICHNUNGEN'").Single)
+
         ' Without a client in the label nothing is merged.
         File.Delete(Ziel)
         Ausführen(Sub()
