@@ -137,13 +137,15 @@ Module mdlAllgemein
     End Function
 
     ''' <summary>
-    ''' Wie viele Kopien des Programms laufen, diese eingeschlossen. Unter Mono heißt der Prozess
-    ''' nach mono; dann zeigt seine Befehlszeile das Programm.
+    ''' Wie viele Kopien des Programms laufen, diese eingeschlossen. Unter Windows zählt der
+    ''' Prozessname. Unter Mono heißt nur die eigene Kopie nach dem Programm, die anderen nach der
+    ''' Laufzeit (mono-sgen); dort zählt jeder Prozess, dessen Befehlszeile die .exe nennt.
     ''' </summary>
     Public Function WieOftLäuftEigenesProgrammBereits(Programmname As String) As Integer
         Dim Anzahl As Integer = Process.GetProcessesByName(Programmname).Length
-        If Anzahl = 0 Then
-            For Each Prozess As Process In Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Anzahl = 0
+            For Each Prozess As Process In Process.GetProcesses
                 Try
                     If File.ReadAllText("/proc/" & Prozess.Id & "/cmdline").Contains(Programmname & ".exe") Then Anzahl += 1
                 Catch ex As Exception
