@@ -142,15 +142,16 @@ Module mdlAllgemein
     ''' Laufzeit (mono-sgen); dort zählt jeder Prozess, dessen Befehlszeile die .exe nennt.
     ''' </summary>
     Public Function WieOftLäuftEigenesProgrammBereits(Programmname As String) As Integer
-        Dim Anzahl As Integer = Process.GetProcessesByName(Programmname).Length
+        Dim Anzahl As Integer = 0
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            Anzahl = 0
             For Each Prozess As Process In Process.GetProcesses
                 Try
                     If File.ReadAllText("/proc/" & Prozess.Id & "/cmdline").Contains(Programmname & ".exe") Then Anzahl += 1
                 Catch ex As Exception
                 End Try
             Next
+        Else
+            Anzahl = Process.GetProcessesByName(Programmname).Length
         End If
         Return Math.Max(Anzahl, 1)
     End Function
