@@ -209,6 +209,7 @@ Public Class FrmEinstReorgSQLite
                 ' Datensätze in 4 Spalten". If counting failed, the total reads 0.
                 DGVSQLite.HeaderText = tablename.Trim & ": " & SQLiteDataset.Tables(tablename).Rows.Count.ToString & " / " & rowCount.ToString & " Datensätze in " & columnCount.ToString & " Spalten"
             Catch ex As Exception
+                MessageBox.Show("Da stimmt was nicht mit dem SQL Ausdruck: " & Chr(13) & Chr(10) & sqlStatement & Chr(13) & Chr(10) & ex.Message)
             End Try
         End If
     End Sub

@@ -66,7 +66,7 @@ Partial Public Class FrmHauptform
 
             TabCounter = TabCounter + 1
             Tab = Replacestr(ICH1, "/", "_")
-            Tab = Replacestr(ICH1, "\", "_")
+            Tab = Replacestr(Tab, "\", "_")
             TxtAuslesenAnzahlDatensatzcounter.Text = TabCounter.ToString
             LblPBarFortschritt.Text = TabCounter.ToString & " / " & AnzahlTabellen.ToString
             Try

@@ -256,7 +256,7 @@ Partial Public Class FrmHauptform
                 ' A type must appear in this Select and in the acquire Select below. A type
                 ' missing from either one shows a message box for every such field, and processing
                 ' then goes on.
-                Case "AUTOINC", "BYTE", "BYTES", "SMALLINT", "BOOLEAN", "SINGLE", "INTEGER", "INT64"
+                Case "AUTOINC", "BYTE", "BYTES", "SMALLINT", "BOOLEAN", "INTEGER", "INT64"
 
                     ' A description is only recorded when the column is created here. Columns that
                     ' already exist get no new description row, but they still get type and size
@@ -418,7 +418,7 @@ Partial Public Class FrmHauptform
                     If Not BP_Field_Fieldtype_Hash.ContainsKey(FBFieldname & "HTMLMS") Then BP_Field_Fieldtype_Hash.Add(FBFieldname & "HTMLMS", "Info")
                     If Not BP_Field_Fieldtype_Hash.ContainsKey(FBFieldname & "HTMLOS") Then BP_Field_Fieldtype_Hash.Add(FBFieldname & "HTMLOS", "Info")
 
-                Case "DOUBLE"
+                Case "DOUBLE", "SINGLE"
 
                     If Not AlleFelder.Contains(FBFieldname) Then
                         NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "REAL;"
@@ -445,7 +445,7 @@ Partial Public Class FrmHauptform
                     End If
 
 
-                    If Not AlleTabellen_mitAllenFeldernFBNamenHash.ContainsKey(BP_Tabname & ":" & FBFieldname) Then AlleTabellen_mitAllenFeldernFBNamenHash.Add(BP_Tabname & ":" & FBFieldname, "REAL")
+                    If Not AlleTabellen_mitAllenFeldernFBNamenHash.ContainsKey(BP_Tabname & ":" & FBFieldname) Then AlleTabellen_mitAllenFeldernFBNamenHash.Add(BP_Tabname & ":" & FBFieldname, "BLOB")
 
                     If Not AlleTabellen_mitAllenFeldernBPNamenHash.Contains(Aufruftabelle & ":" & BPFieldname) Then
                         ' zu was ist gemapped?
@@ -474,7 +474,7 @@ Partial Public Class FrmHauptform
                     SQLTabNameBPFeldname_Platzierung_Hash.Add(BP_Tabname & ":" & BPFieldname, FeldLfNr)
                     FeldLfNr = FeldLfNr + 1
 
-                Case "SINGLE", "INTEGER", "SMALLINT"
+                Case "INTEGER", "SMALLINT"
                     AlleAkquiriertenFelder = AlleAkquiriertenFelder & BPFieldname & ":INTEGER,"
                     SQLTabNameBPFeldname_Platzierung_Hash.Add(BP_Tabname & ":" & BPFieldname, FeldLfNr)
                     FeldLfNr = FeldLfNr + 1
@@ -485,7 +485,7 @@ Partial Public Class FrmHauptform
                     AlleAkquiriertenFelder = AlleAkquiriertenFelder & BPFieldname & ":DATETIME,"
                     SQLTabNameBPFeldname_Platzierung_Hash.Add(BP_Tabname & ":" & BPFieldname, FeldLfNr)
                     FeldLfNr = FeldLfNr + 1
-                Case "DOUBLE"
+                Case "DOUBLE", "SINGLE"
 
                     AlleAkquiriertenFelder = AlleAkquiriertenFelder & BPFieldname & ":FLOAT,"
                     SQLTabNameBPFeldname_Platzierung_Hash.Add(BP_Tabname & ":" & BPFieldname, FeldLfNr)
@@ -521,7 +521,7 @@ Partial Public Class FrmHauptform
                     SQLTabNameBPFeldname_Platzierung_Hash.Add(BP_Tabname & ":" & BPFieldname, FeldLfNr)
                     FeldLfNr = FeldLfNr + 1
 
-                Case "STRINGLIST", "BYTE", "ARRAY", "TABLE", "BLOB", "BLOBTABLE", "FILTERBITS"
+                Case "STRINGLIST", "BYTE", "BYTES", "ARRAY", "TABLE", "BLOB", "BLOBTABLE", "FILTERBITS"
 
                 Case Else
                     Meldung = "Fehler beim Hinzufügen der Acquirelist (Punkt 5) - unbekannter Typ: " & BP_Dataset_Field.FieldType.ToString.ToUpper

@@ -29,12 +29,12 @@ Partial Public Class FrmHauptform
             End If
 
             ' Screen updates are throttled by table size: every record up to 50 records, every
-            ' 10th record for 51 to 499, every 100th record above 500, and always the first
+            ' 10th record for 51 to 499, every 100th record from 500 on, and always the first
             ' record.
             If ((Wert.Rekordanzahl > 50 And Wert.Rekordanzahl < 500) And Wert.Counter Mod 10 = 0) Or _
                Wert.Rekordanzahl <= 50 Or _
                Wert.Counter = 1 Or _
-               (Wert.Rekordanzahl > 500 And Wert.Counter Mod 100 = 0) Then
+               (Wert.Rekordanzahl >= 500 And Wert.Counter Mod 100 = 0) Then
                 Me.TxtAuslesenAnzahlDatensatzcounter.Text = Wert.Counter.ToString
                 ' Setting Value outside Minimum..Maximum throws, so an overshooting counter pins
                 ' the bar to full.
@@ -158,11 +158,11 @@ Partial Public Class FrmHauptform
                 End If
 
                 ' Uses the same throttling as the field reader: every record up to 50, every 10th
-                ' up to 499, every 100th above 500, and always record 1.
+                ' up to 499, every 100th from 500 on, and always record 1.
                 If ((Wert.Rekordanzahl > 50 And Wert.Rekordanzahl < 500) And Wert.Counter Mod 10 = 0) Or _
                Wert.Rekordanzahl <= 50 Or _
                Wert.Counter = 1 Or _
-               (Wert.Rekordanzahl > 500 And Wert.Counter Mod 100 = 0) Then
+               (Wert.Rekordanzahl >= 500 And Wert.Counter Mod 100 = 0) Then
                     Me.TxtAuslesenAnzahlDatensatzcounter.Text = Wert.Counter.ToString
                     Try
                         Me.PBarTabellenfortschritt.Value = IIf(CInt(Wert.Counter) < 1, 1, CInt(Wert.Counter))
@@ -190,7 +190,7 @@ Partial Public Class FrmHauptform
             ' InStr returns 0 when there is no dash, so the suffix is added only once per table
             ' name.
             If InStr(Me.TxtAuslesenTabelle.Text, "-") = 0 Then
-                Me.TxtAuslesenTabelle.Text.Trim()
+                Me.TxtAuslesenTabelle.Text = Me.TxtAuslesenTabelle.Text.Trim()
                 Me.TxtAuslesenTabelle.Text += " - MIRROR"
             End If
             ' The bar is reset to empty because the mirror phase counts against a new total.

@@ -329,7 +329,7 @@ Partial Public Class FrmHauptform
 
             If FieldCount = -1 Then
                 Protokoll.WriteEntry("  !!  Die Tabelle: " & AktuelleTabelleINSQLite & " hat keine gültigen Datenfelder zurückgeliefert und wird übersprungen.", Enumlog.Common)
-                GoTo TabellenDurchlaufEnde
+                GoTo Fertig
             End If
 
             StatusZählerAnzahlEinträgeInZielDatei = 0
@@ -461,7 +461,7 @@ Partial Public Class FrmHauptform
                         ' give the same column name end this call with an exception that is
                         ' not caught here.
                         Select Case AktuellesBPFeld
-                            Case "DOUBLE"
+                            Case "DOUBLE", "SINGLE"
                                 InsertHashtable.Add(HashSQLiteWert, DoubleNOTDBNull(ValueList.GetValue(CRF), 0))
                             Case "BOOLEAN"
                                 InsertHashtable.Add(HashSQLiteWert, BooleanNotDBnull(ValueList.GetValue(CRF), False))
@@ -495,7 +495,7 @@ Partial Public Class FrmHauptform
 
                             Case "DATE", "DATETIME", "TIME"
                                 InsertHashtable.Add(HashSQLiteWert, DateNOTDBNull(ValueList.GetValue(CRF), #1/1/1900#))
-                            Case "SINGLE", "INTEGER", "SMALLINT"
+                            Case "INTEGER", "SMALLINT"
                                 InsertHashtable.Add(HashSQLiteWert, IntegerNotDBNull(ValueList.GetValue(CRF), 0))
                             Case "AUTOINC", "INT64"
                                 InsertHashtable.Add(HashSQLiteWert, LongNotDBNull(ValueList.GetValue(CRF), 0))

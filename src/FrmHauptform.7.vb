@@ -20,7 +20,7 @@ Partial Public Class FrmHauptform
     ''' stops the loop.
     ''' </summary>
     Private Sub CmdDokumente_Click(sender As System.Object, e As System.EventArgs) Handles CmdDokumente.Click
-        Dim Tempordner As String = "C:\temp\Dokumente\"
+        Dim Tempordner As String = TxtTempDokOrdner.Text & "\"
         Dim BPDokumente As AutoDataSet
         Dim BPDokument As IAutoDokument2
         Dim StrDokKlasse As String
@@ -119,7 +119,7 @@ Partial Public Class FrmHauptform
                         BPDokument.DataSet.Fields("ID").AsInteger = CurrentDokItem
                         ' A document ID missing here is skipped without a log entry. The file name
                         ' is ID, hyphen and the EXT text with no dot added, e.g. ID 42 and EXT
-                        ' "PDF" give "C:\temp\Dokumente\42-PDF".
+                        ' "PDF" give "42-PDF" in the temp folder.
                         If BPDokument.DataSet.GotoKey Then
                             'Dokument vorhanden
                             BPDokument.GetDokData(Tempordner & CurrentDokItem.ToString & "-" & StringNOTDBNull(BPDokumente.Fields("EXT").Text, ""))
@@ -265,7 +265,7 @@ NÄCHSTE_SCHLEIFE:
         Me.Top = screen.Y
         ' Aligns the form to the right edge of the working area (screen minus taskbar), e.g. width
         ' 1920 and form width 800 give Left 1120.
-        Me.Left = screen.Width - Me.Width
+        Me.Left = screen.Right - Me.Width
     End Sub
 
     Private Sub PBoxLinksUnten_Click(sender As System.Object, e As System.EventArgs) Handles PBoxLinksUnten.Click
@@ -274,14 +274,14 @@ NÄCHSTE_SCHLEIFE:
         Me.Left = screen.X
         ' Aligns the form to the bottom of the working area, e.g. height 1040 and form height 600
         ' give Top 440.
-        Me.Top = screen.Height - Me.Height
+        Me.Top = screen.Bottom - Me.Height
     End Sub
 
     Private Sub PBoxRechtsUnten_Click(sender As System.Object, e As System.EventArgs) Handles PBoxRechtsUnten.Click
         Dim screen As Rectangle = SystemInformation.WorkingArea
 
-        Me.Top = screen.Height - Me.Height
-        Me.Left = screen.Width - Me.Width
+        Me.Top = screen.Bottom - Me.Height
+        Me.Left = screen.Right - Me.Width
     End Sub
 
     Private Sub CmdAnleitung_Click(sender As Object, e As EventArgs) Handles CmdAnleitung.Click
@@ -303,8 +303,10 @@ NÄCHSTE_SCHLEIFE:
                 Try
                     ' The per-client key is created only when it does not exist yet, so settings
                     ' already stored there are kept.
-                    If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Allerex\" & "BPBackup2SQL\" & StrMandant) IsNot Nothing Then
+                    Dim Mandantenschlüssel As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Allerex\" & "BPBackup2SQL\" & StrMandant)
+                    If Mandantenschlüssel IsNot Nothing Then
                         BlnschonVorhanden = True
+                        Mandantenschlüssel.Close()
                     End If
                 Finally
                     My.Computer.Registry.CurrentUser.Close()

@@ -97,6 +97,7 @@ Partial Public Class FrmHauptform
                     Anzahl += 1
                     Protokoll.WriteEntry(Anzahl.ToString & ": Bearbeitet wird Dateiname: " & dateiname & " ----------------------------------------", 999)
 
+                    cmdMaster.Dispose()
                     cmdMaster = New System.Data.SQLite.SQLiteCommand(SQLite_Tabellen)
 
                     ' Single quotes in the path are doubled for the SQL literal. The schema alias
@@ -129,8 +130,9 @@ Partial Public Class FrmHauptform
                         indexname = rowTab2("name").ToString
                         ' The new index name is IDX, a running number and the old name from its
                         ' first underscore on. For example, "T_ABC" with counter 3 becomes
-                        ' "IDX3_ABC". The counter is not reset per file, so names stay unique
-                        ' across all files.
+                        ' "IDX3_ABC"; a name without one, such as "ABC", gets it put in front. The
+                        ' counter is not reset per file, so names stay unique across all files.
+                        If InStr(indexname, "_") = 0 Then indexname = "_" & indexname
                         indexname = Mid(indexname, InStr(indexname, "_"))
                         indexname = "IDX" & Index.ToString & indexname
                         Index += 1
@@ -209,15 +211,14 @@ Partial Public Class FrmHauptform
 
         Protokoll.WriteEntry("Tabelle '1_ALLE_FELDBEZEICHNUNGEN' wurde angelegt mit allen Werten.", 999)
 
-        TabellenSQL = "Select * from '1_ALLE_FELDBEZEICHNUNGEN';"
+        TabellenSQL = "Select rowid as CSZEILE, * from '1_ALLE_FELDBEZEICHNUNGEN';"
 
         SQLiteFillDataset("TABELLEN", 27, "", TabellenSQL, "", Nothing, Nothing)
         PBarFortschritt.Value = 0
         PBarFortschritt.Maximum = SQLiteDataset.Tables("TABELLEN").Rows.Count + 1
 
         Protokoll.WriteEntry("Die Tabelle '1_ALLE_FELDBEZEICHNUNGEN' wird neu durchnummeriert bei insgesamt: " & SQLiteDataset.Tables("TABELLEN").Rows.Count.ToString & " Datenreihen...", 999)
-        ' This index is built before the updates so that each update's lookup on TABELLE, FELD and
-        ' CSID can use it.
+        ' The index on TABELLE, FELD and CSID stays in the joined file for lookups there.
         SQLCommand = "CREATE INDEX TABELLEFELDCSID ON " & Chr(34) & "1_ALLE_FELDBEZEICHNUNGEN" & Chr(34) & "  (TABELLE,FELD,CSID ASC );"
         cmdMaster.CommandText = SQLCommand
         cmdMaster.ExecuteNonQuery()
@@ -226,8 +227,8 @@ Partial Public Class FrmHauptform
         SQLCommand = ""
         For Each rowTab2 In SQLiteDataset.Tables("TABELLEN").Rows
             ' CSIDs are renumbered 1, 2, 3… in the order the rows were read. Each row is found by
-            ' TABELLE, FELD and its old CSID, so those three must together pick out one row.
-            SQLCommand += "Update '1_ALLE_FELDBEZEICHNUNGEN' set CSID=" & Anzahl.ToString & " where TABELLE='" & rowTab2("TABELLE").ToString.Replace("'", "''") & "' AND FELD='" & rowTab2("FELD").ToString.Replace("'", "''") & "' AND CSID=" & rowTab2("CSID").ToString & ";"
+            ' its rowid, since TABELLE, FELD and an old CSID can match a row renumbered before.
+            SQLCommand += "Update '1_ALLE_FELDBEZEICHNUNGEN' set CSID=" & Anzahl.ToString & " where rowid=" & rowTab2("CSZEILE").ToString & ";"
             Anzahl += 1
             ' The bar is moved every 10 rows. The maximum is rows plus one, and the check keeps
             ' the value inside it.

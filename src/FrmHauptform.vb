@@ -101,6 +101,7 @@ Partial Public Class FrmHauptform
             If Not RegistryKey Is Nothing Then
                 'Key exists
                 KeyExists = True
+                RegistryKey.Close()
             End If
         Finally
             'Close the registry

@@ -69,8 +69,10 @@ Public Class FrmLogin
 
         Dim BPAnmeldedaten As Boolean = False
         Try
-            If My.Computer.Registry.CurrentUser.OpenSubKey("Software\Allerex\BPBackup2SQL") IsNot Nothing Then
+            Dim Programmschlüssel As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Allerex\BPBackup2SQL")
+            If Programmschlüssel IsNot Nothing Then
                 BPAnmeldedaten = True
+                Programmschlüssel.Close()
             End If
         Finally
             My.Computer.Registry.CurrentUser.Close()
@@ -129,7 +131,8 @@ Public Class FrmLogin
             CmdAbbruch.Enabled = False
             CmdOK.Enabled = False
             ' The handler ignores sender and e, so passing Nothing is enough. Both buttons are
-            ' disabled first, and the Fehler path enables them again if the login fails.
+            ' disabled first, and the Fehler path enables them again if the login fails or an
+            ' entry is rejected.
             CmdOK_Click(Nothing, Nothing)
         Else
             If CheckForUpdate("https://www.allerex.example/Dateien/V5/" & CSProgrammName &
@@ -153,21 +156,21 @@ Public Class FrmLogin
         ' disabled.
         If TxtBPFirmenname.Text = "" Then
             MessageBox.Show("Der Firmenname darf nicht leer sein. Klicken Sie auf den Button mit den 3 Punkten.")
-            Exit Sub
+            GoTo Eingabefehler
         End If
         ' The placeholders compared here are the registry defaults set in FrmLogin_Load, compared
         ' in lower case.
         If TxtBPFirmenname.Text.ToLower = "<firmenname>" Then
             MessageBox.Show("Der Firmenname ist noch nicht korrekt. Klicken Sie auf den Button mit den 3 Punkten.")
-            Exit Sub
+            GoTo Eingabefehler
         End If
         If ComboBPMandant.Text.ToLower = "<mandant>" Then
             MessageBox.Show("Der Mandant ist noch nicht korrekt.")
-            Exit Sub
+            GoTo Eingabefehler
         End If
         If TxtBPAnmeldename.Text.ToLower = "<bpanmeldename>" Or TxtBPAnmeldename.Text.Trim = "" Then
             MessageBox.Show("Der Anmeldename ist noch nicht korrekt.")
-            Exit Sub
+            GoTo Eingabefehler
         End If
 
         Cursor = Cursors.WaitCursor
@@ -317,7 +320,8 @@ Public Class FrmLogin
         Exit Sub
 
 ' This is the shared failure path. It releases the COM object, clears the password and enables
-' both buttons again so the user can retry.
+' both buttons again so the user can retry. A rejected entry only enables the buttons again (the
+' autologon disabled them).
 Fehler:
         Meldung = "Fehler beim Versuch eine Verbindung zu " & BPProgrammversion & " herzustellen."
         ' Checked for Nothing because this path can be reached before Protokoll has been used in
@@ -328,6 +332,7 @@ Fehler:
         BPAPP_ComObject_loeschen()
         Cursor = Cursors.Default
         TxtBPKennwort.Text = ""
+Eingabefehler:
         CmdOK.Enabled = True
         CmdAbbruch.Enabled = True
         Exit Sub
@@ -362,7 +367,7 @@ Fehler:
             Try
                 Process.Start(startInfo)
             Catch exx As Exception
-                Meldung = "Der Ordner " & CommonAppDataFolder & " kann nicht geöffnet werden: " & ex.Message
+                Meldung = "Der Ordner " & CommonAppDataFolder & " kann nicht geöffnet werden: " & exx.Message
                 MessageBox.Show(Meldung)
             End Try
         End Try
@@ -383,6 +388,7 @@ Fehler:
         Try
             Process.Start(csHilfeDatei)
         Catch ex As Exception
+            MsgBox("Die Hilfedatei: " & csHilfeDatei & " kann nicht geöffnet werden: " & ex.Message, vbOKOnly)
         End Try
     End Sub
 

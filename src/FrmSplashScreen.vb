@@ -121,7 +121,7 @@ Public NotInheritable Class FrmSplashScreen
                         If ParameterValue.Trim = "" Then
                             MessageBox.Show("Beim Parameter 'M:' fehlt die Bezeichnung des Mandanten!")
                         Else
-                            ProgrammStartParameterHashTable.Add("m", ParameterValue)
+                            ProgrammStartParameterHashTable("m") = ParameterValue
                         End If
 
                     Case "a", "auswahl"
@@ -130,12 +130,12 @@ Public NotInheritable Class FrmSplashScreen
                         If ParameterValue <> "1" And ParameterValue <> "2" And ParameterValue <> "3" And ParameterValue <> "4" Then
                             MessageBox.Show("Der Parameter A gestattet nur Werte mit 1,2,3 oder 4")
                         Else
-                            ProgrammStartParameterHashTable.Add("a", CInt(ParameterValue))
+                            ProgrammStartParameterHashTable("a") = CInt(ParameterValue)
                         End If
                     Case "j", "join"
                             ' Only the presence of "j" matters; any value after the colon is
-                            ' ignored.
-                            ProgrammStartParameterHashTable.Add("j", 0)
+                            ' ignored. A parameter given twice keeps its last value.
+                            ProgrammStartParameterHashTable("j") = 0
                 End Select
             End If
         Next

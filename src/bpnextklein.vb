@@ -55,11 +55,12 @@ Module bpnextklein
             ' GetKundendaten fills the three Object fields of the structure through its arguments.
             BPapp.GetKundendaten(BPKundendaten.Kundennummer, BPKundendaten.Firmenname, BPKundendaten.Postleitzahl)
         Catch exB As Exception
-            ' Only this exact message text triggers a new Init. Any other wording takes the Else
-            ' branch and ends the function with False.
+            ' Only this exact message text triggers a new Init and a second read. Any other wording
+            ' takes the Else branch and ends the function with False.
             If exB.Message = "Büro Plus ist nicht initialisiert" Then
                 Try
                     BPapp.Init("GetKundendaten", "", "", "")
+                    BPapp.GetKundendaten(BPKundendaten.Kundennummer, BPKundendaten.Firmenname, BPKundendaten.Postleitzahl)
                 Catch exCB As Exception
                     Meldung = "Modul: BPgetKundendaten: Ein Fehler ist aufgetreten bei BPapp.GetKundendaten"
                     Cursor.Current = Cursors.Default

@@ -204,6 +204,7 @@ Module mdlAllgemein
         Try
             Process.Start(Dateiname)
         Catch ex As Exception
+            MsgBox("Die Datei: " & Dateiname & " kann nicht geöffnet werden: " & ex.Message, vbOKOnly)
         End Try
     End Sub
 

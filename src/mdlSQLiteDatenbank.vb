@@ -49,9 +49,10 @@ Module mdlSQLiteDatenbank
         Dim ID As Long
     End Structure
     ''' <summary>
-    ''' Fills SQLiteDataset with a table named DatasetTablename, or Tabellenname when that is empty,
-    ''' using the adapter in slot DataAdapterNummer. Logs and returns False on failure; a failed
-    ''' Remove also shows a message box.
+    ''' Fills DatasetBezeichnung (SQLiteDataset when none is given) with a table named
+    ''' DatasetTablename, or Tabellenname when that is empty, using the adapter in slot
+    ''' DataAdapterNummer. Logs and returns False on failure; a failed Remove also shows a message
+    ''' box.
     ''' </summary>
     Public Function SQLiteFillDataset(Tabellenname As String, DataAdapterNummer As Integer, Optional WhereKlausel As String = "", Optional SQL_Ausdruck As String = "", Optional DatasetTablename As String = "", Optional SQLiteCON As SQLiteConnection = Nothing, Optional DatasetBezeichnung As DataSet = Nothing) As Boolean
         Dim SQL As String
@@ -92,12 +93,12 @@ Module mdlSQLiteDatenbank
             ' it rather than replacing them, and a table left by a different query would keep its
             ' old columns.
             If DatasetTablename <> "" Then
-                If SQLiteDataset.Tables.Contains(DatasetTablename) Then
-                    SQLiteDataset.Tables.Remove(DatasetTablename)
+                If DatasetBezeichnung.Tables.Contains(DatasetTablename) Then
+                    DatasetBezeichnung.Tables.Remove(DatasetTablename)
                 End If
             Else
-                If SQLiteDataset.Tables.Contains(Tabellenname) Then
-                    SQLiteDataset.Tables.Remove(Tabellenname)
+                If DatasetBezeichnung.Tables.Contains(Tabellenname) Then
+                    DatasetBezeichnung.Tables.Remove(Tabellenname)
                 End If
             End If
         Catch ex As Exception
@@ -123,9 +124,9 @@ Module mdlSQLiteDatenbank
             SQLite_EXECUTE = True
             Try
                 If DatasetTablename <> "" Then
-                    SQLiteDataAdapter(DataAdapterNummer).Fill(SQLiteDataset, DatasetTablename)
+                    SQLiteDataAdapter(DataAdapterNummer).Fill(DatasetBezeichnung, DatasetTablename)
                 Else
-                    SQLiteDataAdapter(DataAdapterNummer).Fill(SQLiteDataset, Tabellenname)
+                    SQLiteDataAdapter(DataAdapterNummer).Fill(DatasetBezeichnung, Tabellenname)
                 End If
                 SQLite_EXECUTE = False
                 Exit While
@@ -164,10 +165,10 @@ Module mdlSQLiteDatenbank
         ' Int16 columns without a default get False as their default value. Errors in this step
         ' are ignored.
         Try
-            For I As Integer = 0 To SQLiteDataset.Tables(Tabellenname).Columns.Count - 1
-                If SQLiteDataset.Tables(Tabellenname).Columns(I).DataType.ToString = "System.Int16" Then
-                    If SQLiteDataset.Tables(Tabellenname).Columns(I).DefaultValue Is DBNull.Value Then
-                        SQLiteDataset.Tables(Tabellenname).Columns(I).DefaultValue = False
+            For I As Integer = 0 To DatasetBezeichnung.Tables(Tabellenname).Columns.Count - 1
+                If DatasetBezeichnung.Tables(Tabellenname).Columns(I).DataType.ToString = "System.Int16" Then
+                    If DatasetBezeichnung.Tables(Tabellenname).Columns(I).DefaultValue Is DBNull.Value Then
+                        DatasetBezeichnung.Tables(Tabellenname).Columns(I).DefaultValue = False
                     End If
                 End If
             Next
@@ -199,6 +200,7 @@ Module mdlSQLiteDatenbank
                 ' the most recent insert on that connection. A failed lookup sets 0 but does not
                 ' make the call fail.
                 SQLiteAbfrage = "SELECT last_insert_rowid();"
+                Kommando.Dispose()
                 Kommando = New SQLiteCommand(SQLiteAbfrage, SQLite_Tabellen)
                 SQLite_LastInsertedId = CLng(Kommando.ExecuteScalar)
             Catch ex As Exception
@@ -342,7 +344,7 @@ Module mdlSQLiteDatenbank
     Public Function SQLiteExistsTable(Tabellenname As String) As Boolean
         Dim RESULTTABLE As Boolean = False
         Dim SQLMASTERAKTIVE As String = "SELECT name FROM sqlite_master WHERE type='table';"
-        SQLiteFillDataset("SHOWTABLES", 100, , SQLMASTERAKTIVE)
+        If Not SQLiteFillDataset("SHOWTABLES", 100, , SQLMASTERAKTIVE) Then Return False
 
         For Each ROW As DataRow In SQLiteDataset.Tables("SHOWTABLES").Rows
             If ROW.Item("name").ToString.ToUpper = Tabellenname.ToUpper Then
@@ -483,7 +485,7 @@ Module mdlSQLiteDatenbank
     ''' A new table gets CSID as INTEGER PRIMARY KEY AUTOINCREMENT, an alias of the rowid whose
     ''' values are never reused. It also gets created_at and updated_at, both defaulting to local
     ''' time. The table name is upper-cased. autoincfieldname is used only when the table already
-    ''' exists and for the trigger.
+    ''' exists, as a plain column added then.
     ''' </summary>
     Public Function SQLiteCreateTable(Tabellenname As String, Optional autoincfieldname As String = "ID", Optional SQLiteCON As SQLiteConnection = Nothing) As Boolean
         'Wichtig ist, ein neues Inkrementfeld kann nicht unique sein denn die neue Spalte wird immer
@@ -502,11 +504,13 @@ Module mdlSQLiteDatenbank
                                 ");", SQLiteCON)
         Else
             If SQLiteExistsField(Tabellenname, autoincfieldname) = False Then
-                CS1 = "ALTER TABLE '" & UCase(Tabellenname) & "' ADD '" & UCase(autoincfieldname) & "' Integer PRIMARY KEY AUTOINCREMENT)"
+                CS1 = "ALTER TABLE '" & UCase(Tabellenname) & "' ADD '" & UCase(autoincfieldname) & "' Integer"
                 SQLiteExecuteSQLNonQuery(CS1)
             End If
         End If
-        SQLiteCreateUpdated_AtTrigger(Tabellenname, "upd_updated_at", "updated_at", autoincfieldname)
+        ' Trigger names are unique per file, so each table gets its own. The updated row is found by
+        ' CSID, the key every table made here has.
+        SQLiteCreateUpdated_AtTrigger(Tabellenname, "upd_updated_at_" & Tabellenname.ToUpper, "updated_at", "CSID")
         Return True
     End Function
     ''' <summary>
@@ -532,14 +536,15 @@ Module mdlSQLiteDatenbank
     Public Function SQLiteCreateAutoincrementIDTrigger(Tabellenname As String, Optional IDFeldname As String = "CSID") As Boolean
         Dim CS1 As String
 
-        CS1 = "CREATE TRIGGER IF Not EXISTS ensure_increment" & vbCrLf
-        CS1 = CS1 & " BEFORE INSERT On " & Tabellenname & vbCrLf
+        ' SQLite cannot assign NEW, so the inserted row gets its number by an update right after.
+        CS1 = "CREATE TRIGGER IF Not EXISTS ensure_increment_" & Tabellenname & vbCrLf
+        CS1 = CS1 & " AFTER INSERT On " & Tabellenname & vbCrLf
         CS1 = CS1 & " For EACH ROW" & vbCrLf
+        CS1 = CS1 & " WHEN NEW." & IDFeldname & " IS NULL" & vbCrLf
         CS1 = CS1 & " BEGIN" & vbCrLf
-        CS1 = CS1 & " Select CASE" & vbCrLf
-        CS1 = CS1 & " WHEN NEW.CSID IS NULL THEN" & vbCrLf
+        CS1 = CS1 & " UPDATE " & Tabellenname & " SET " & IDFeldname & " =" & vbCrLf
         CS1 = CS1 & " (SELECT COALESCE(MAX(" & IDFeldname & "), 0) + 1 FROM " & Tabellenname & ")" & vbCrLf
-        CS1 = CS1 & " End INTO New." & IDFeldname & ";" & vbCrLf
+        CS1 = CS1 & " WHERE rowid = NEW.rowid;" & vbCrLf
         CS1 = CS1 & " End;" & vbCrLf
         SQLiteExecuteSQLNonQuery(CS1)
         Return True
@@ -575,9 +580,10 @@ Module mdlSQLiteDatenbank
                 End If
         End Select
 
-        ' SQLite accepts NOT NULL in ADD COLUMN only together with a non-NULL default.
+        ' SQLite accepts NOT NULL in ADD COLUMN only together with a non-NULL default, so the
+        ' column gets 0 or an empty text.
         If Null_erlaubt = False Then
-            CS1 = CS1 & " Not NULL "
+            CS1 = CS1 & " Not NULL DEFAULT " & If(Feldtyp = SQLiteFeldtypen.INTEGER Or Feldtyp = SQLiteFeldtypen.REAL, "0", "''")
         End If
 
         SQLiteCreateTableField = False
@@ -832,7 +838,7 @@ Module mdlSQLiteDatenbank
 
             SQLString = "update '" & Tabellenname & "' set "
             For Each eintrag As DictionaryEntry In Hashliste
-                SQLString = SQLString & Tabellenname & "." & eintrag.Key.ToString & "=@" & eintrag.Key.ToString & ","
+                SQLString = SQLString & eintrag.Key.ToString & "=@" & eintrag.Key.ToString & ","
             Next
             SQLString = Left(SQLString, SQLString.Length - 1)
             SQLString = SQLString & " " & WhereAusdruck
@@ -867,7 +873,7 @@ Module mdlSQLiteDatenbank
         Dim tabellenNamen As New HashSet(Of String)
         tabellenNamen.Clear()
         Dim sql = "SELECT name FROM sqlite_master WHERE type='table' and name<>'sqlite_sequence' order by name"
-        SQLiteFillDataset("SHOWTABLES", 100, , sql, "SHOWTABLES")
+        If Not SQLiteFillDataset("SHOWTABLES", 100, , sql, "SHOWTABLES") Then Return tabellenNamen
 
         For Each tabName As DataRow In SQLiteDataset.Tables("SHOWTABLES").Rows
             tabellenNamen.Add(tabName("name").ToString)

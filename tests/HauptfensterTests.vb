@@ -172,6 +172,9 @@ Public Class HauptfensterTests
                                    Lesen(Artikel, "select TABELLE || ' ' || FELD || ' ' || FELDTYP || ' ' || FELDLAENGE || ' ' || KOMMENTAR from CS_FELDBEZEICHNUNGEN"))
                       Assert.Equal({"IDX1_CSIDFORCHILD ARTIKEL", "IDXARTIKELSEL_CSID ARTIKELSEL", "IDXARTIKELVK0_CSID ARTIKELVK0", "IDXARTIKEL_CSID ARTIKEL"},
                                    Lesen(Artikel, "select name || ' ' || tbl_name from sqlite_master where type='index' and name not like 'IDXARTIKELVK%' or name='IDXARTIKELVK0_CSID' order by name"))
+                      ' Every table has its own updated_at trigger, which finds the row by CSID.
+                      Assert.Equal(Tabellen(Artikel), Lesen(Artikel, "select tbl_name from sqlite_master where type='trigger' order by tbl_name"))
+                      Assert.NotEqual("2000-01-01", Lesen(Artikel, "insert into ARTIKELSEL (CSID, updated_at) values (7, '2000-01-01'); update ARTIKELSEL set created_at = created_at; select updated_at from ARTIKELSEL").Single)
 
                       Assert.Equal({"CS_FELDBEZEICHNUNGEN", "VORGANG", "VORGANGSEL", "VORGANG_POSITION", "VORGANG_POSITIONSEL"}, Tabellen(Vorgang))
                       Assert.Equal({"VORGANG", "VORGANG", "VORGANG_POSITION", "VORGANG_POSITION"}, Lesen(Vorgang, "select TABELLE from CS_FELDBEZEICHNUNGEN order by TABELLE"))
@@ -216,6 +219,18 @@ Public Class HauptfensterTests
     End Sub
 
     <Fact>
+    Public Sub Dokumente_schreibt_die_Dokumente_in_den_temp_Ordner()
+        Ausführen(Sub()
+                      Dim Haupt = Hauptfenster("DEMO")
+                      Dim Ordner = Haupt.TxtTempDokOrdner.Text
+                      Haupt.CmdDokumente.Visible = True
+                      Haupt.CmdDokumente.PerformClick()
+                      Assert.Equal({"1-.txt", "2-.txt", "3-.txt"}, Directory.GetFiles(Ordner).Select(Function(d) Path.GetFileName(d)).OrderBy(Function(d) d))
+                      Assert.StartsWith("Rahmenvertrag mit Schreibwaren Huber KG", File.ReadAllText(Path.Combine(Ordner, "2-.txt")))
+                  End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Knotenpfad_ohne_Datensatzanzahl()
         Ausführen(Sub()
                       Dim Haupt As New FrmHauptform
@@ -248,12 +263,12 @@ Public Class HauptfensterTests
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Haupt.Cmd4_FelderAnlegen.PerformClick()
                       Dim Artikel = Path.Combine(Ordner, "ARTIKEL.SQLITE")
-                      Assert.Equal({"ID INTEGER", "ARTNR TEXT(30)", "KUBEZ1 TEXT(80)", "LTZAEND TEXT", "B1 INTEGER", "S1 INTEGER", "F1 INTEGER", "I64 INTEGER", "G1 TEXT", "R1 TEXT",
+                      Assert.Equal({"ID INTEGER", "ARTNR TEXT(30)", "KUBEZ1 TEXT(80)", "LTZAEND TEXT", "B1 INTEGER", "S1 INTEGER", "F1 REAL", "I64 INTEGER", "G1 TEXT", "R1 TEXT",
                                     "SL TEXT", "ML TEXT", "IL TEXT", "ST TEXT(12)", "ZT TEXT", "DT TEXT", "NOTIZ TEXT", "NOTIZRTF TEXT", "NOTIZHTMLMS TEXT", "NOTIZHTMLOS TEXT"}, Spalten(Artikel, "ARTIKEL").Skip(5))
                       Assert.Equal({"SEL9 TEXT", "SEL9RTF TEXT", "SEL9HTMLMS TEXT", "SEL9HTMLOS TEXT"}, Spalten(Artikel, "ARTIKELSEL").Skip(3))
                       Assert.Equal({"VK10_PREIS REAL"}, Spalten(Artikel, "ARTIKELVK10").Skip(3))
                       Assert.Equal({"ARTIKEL", "ARTIKELSEL", "ARTIKELVK10", "CS_FELDBEZEICHNUNGEN"}, Tabellen(Artikel))
-                      Assert.Equal("ID:INT64,ArtNr:TEXT,KuBez1:TEXT,LtzAend:DATETIME,S1:INTEGER,F1:INTEGER,I64:INT64,G1:TEXT,R1:TEXT,ML:TEXT,IL:TEXT,ST:TEXT,ZT:DATETIME,DT:DATETIME," &
+                      Assert.Equal("ID:INT64,ArtNr:TEXT,KuBez1:TEXT,LtzAend:DATETIME,S1:INTEGER,F1:FLOAT,I64:INT64,G1:TEXT,R1:TEXT,ML:TEXT,IL:TEXT,ST:TEXT,ZT:DATETIME,DT:DATETIME," &
                                    "Notiz:TEXT,Sel9:TEXT,Sel9:DATASTRING,VK10.Preis:FLOAT,VK3.Bez:TEXT", SQLTabname_Acquirestring_Hash("ARTIKEL"))
                       Assert.Equal("", AlleMeldungen)
                   End Sub)
@@ -269,6 +284,34 @@ Public Class HauptfensterTests
                       SQLiteExecuteSQLNonQuery("create table T (A, B); create index IDX3_CSIDFORCHILD on T (A); create index IDX12_CSIDFORCHILD on T (B); create index IDX40_ID on T (A)")
                       Assert.Equal(12, SQLite_GetGlobaleIndexNummerierung("_CSIDFORCHILD"))
                       SQLite_Tabellen.Close()
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SQLite_Hilfen_ändern_Zeilen_und_legen_Pflichtfelder_und_Zähler_an()
+        Ausführen(Sub()
+                      Dim Datei = Path.Combine(NeuerOrdner(), "X.SQLITE")
+                      Assert.True(SQLiteCreateDatabase(Datei))
+                      Assert.True(SQLiteConnectToDatabase(Datei))
+                      SQLiteCreateTable("T", "CSID")
+                      SQLiteCreateTableField("T", "MENGE", SQLiteFeldtypen.INTEGER, True)
+                      SQLiteSQL_UpdateOrInsert_Hash(SQLiteUorI_ENUM.INSERT, "T", New Hashtable From {{"MENGE", 1}})
+                      ' a field that may not be empty, added to a table with rows, gets a default
+                      Assert.True(SQLiteCreateTableField("T", "NAME", SQLiteFeldtypen.TEXT, False))
+                      Assert.True(SQLiteCreateTableField("T", "ANZAHL", SQLiteFeldtypen.INTEGER, False))
+                      Assert.Equal(0L, SQLiteSQL_UpdateOrInsert_Hash(SQLiteUorI_ENUM.UPDATE, "T", New Hashtable From {{"NAME", "b"}}, "where MENGE = 1"))
+                      Assert.Equal("b", SQLiteGetOneStringValue("select NAME from T"))
+
+                      SQLiteExecuteSQLNonQuery("create table Z (NR INTEGER, A)")
+                      SQLiteCreateAutoincrementIDTrigger("Z", "NR")
+                      SQLiteExecuteSQLNonQuery("insert into Z (A) values ('x'); insert into Z (A) values ('y')")
+                      Assert.Equal("1,2", SQLiteGetOneStringValue("select group_concat(NR) from (select NR from Z order by rowid)"))
+
+                      ' the file is damaged meanwhile: no table, and no crash
+                      SQLite_Tabellen.Close()
+                      SQLiteConnection.ClearAllPools()
+                      File.WriteAllText(Datei, "kein SQLite")
+                      Assert.False(SQLiteExistsTable("T"))
                   End Sub)
     End Sub
 
@@ -291,7 +334,14 @@ Public Class HauptfensterTests
 
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Haupt.Cmd4_FelderAnlegen.PerformClick()
-                      Assert.Equal(Erster, Stand())
+                      ' On the existing tables only the key columns SEL and VK tables are made with come in.
+                      Assert.Equal("CSSELID INTEGER", Spalten(Path.Combine(Haupt.TxtDBSQLite.Text, "VORGANG.SQLITE"), "VORGANG_POSITIONSEL").Last)
+                      Assert.Equal("CSVKID INTEGER", Spalten(Path.Combine(Haupt.TxtDBSQLite.Text, "ARTIKEL.SQLITE"), "ARTIKELVK0").Last)
+                      Assert.Equal(Erster.Split(CChar(vbLf)).Where(Function(z) Not z.StartsWith("table")), Stand().Split(CChar(vbLf)).Where(Function(z) Not z.StartsWith("table")))
+                      Dim Zweiter = Stand()
+                      Haupt.Cmd3_TabellenAnlegen.PerformClick()
+                      Haupt.Cmd4_FelderAnlegen.PerformClick()
+                      Assert.Equal(Zweiter, Stand())
                       Assert.Equal(Liste, SQLTabname_Acquirestring_Hash("ARTIKEL"))
                       Assert.True(Haupt.Cmd5_DatenAuslesen.Enabled)
                       Assert.Equal("", AlleMeldungen)

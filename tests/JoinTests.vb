@@ -31,12 +31,17 @@ Public Class JoinTests
                       Haupt.Cmd3_TabellenAnlegen.PerformClick()
                       Haupt.Cmd4_FelderAnlegen.PerformClick()
                       File.WriteAllText(Ziel, "alt")
+                      ' an index made by hand without an underscore, and two files describing the same field
+                      Werte(Path.Combine(Ordner, "ARTIKEL.SQLITE"), "create index ARTNRINDEX on ARTIKEL (ARTNR)")
+                      For Each Extra In {"EXTRA1", "EXTRA2"}
+                          Werte(Path.Combine(Ordner, Extra & ".SQLITE"), "create table CS_FELDBEZEICHNUNGEN (CSID INTEGER PRIMARY KEY AUTOINCREMENT, created_at TEXT, updated_at TEXT, TABELLE TEXT, FELD TEXT, KOMMENTAR TEXT, FELDTYP TEXT, FELDLAENGE INTEGER); insert into CS_FELDBEZEICHNUNGEN (TABELLE, FELD) values ('EXTRA', 'WERT')")
+                      Next
                       Haupt.Cmd_JoinTabellen.PerformClick()
                       Assert.Equal("Join fertig", Haupt.LblPBarFortschritt.Text)
                   End Sub)
         Assert.DoesNotContain(".SQLITE", AlleMeldungen)
 
-        Dim Quellen = {"ARTIKEL", "ADRESSEN", "VORGANG", "BILDER", "DOKUMENTE"}
+        Dim Quellen = {"ARTIKEL", "ADRESSEN", "VORGANG", "BILDER", "DOKUMENTE", "EXTRA1", "EXTRA2"}
         Dim Tabellen = Werte(Ziel, "select name from sqlite_master where type='table'")
         Dim Indizes = Werte(Ziel, "select name from sqlite_master where type='index' and name<>'TABELLEFELDCSID'")
         Dim Anzahl = 0, AnzahlIndizes = 0
@@ -53,6 +58,7 @@ Public Class JoinTests
         Assert.Contains("ARTNR", Werte(Ziel, "select name from pragma_table_info('ARTIKEL')"))
         ' Indexes are made anew as IDX<n>_<rest of the old name>, n running over all files.
         Assert.Contains("IDX1_CSID", Indizes)
+        Assert.Single(Indizes, Function(i) i.EndsWith("_ARTNRINDEX"))
         Assert.All(Indizes, Sub(i) Assert.StartsWith("IDX", i))
         Assert.Equal(Enumerable.Range(1, AnzahlIndizes), Indizes.Select(Function(i) CInt(i.Substring(3, i.IndexOf("_") - 3))).OrderBy(Function(n) n))
         Assert.Equal(Enumerable.Range(1, Anzahl).Select(Function(i) i.ToString), Werte(Ziel, "select CSID from '1_ALLE_FELDBEZEICHNUNGEN' order by CSID"))

@@ -26,6 +26,28 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub Autologon_mit_abgelehnter_Eingabe_gibt_die_Knöpfe_wieder_frei()
+        Meldungen.Clear()
+        Ausführen(Sub()
+                      My.MyProject.Forms.FrmHauptform = Nothing
+                      My.MyProject.Forms.FrmLogin = Nothing
+                      StandInEinrichten()
+                      Microsoft.Win32.Registry.SetValue(Einstellungen, "BPANMELDENAME", "")
+                      ProgrammStartParameterHashTable("m") = "DEMO"
+                      Try
+                          Dim Login = My.MyProject.Forms.FrmLogin
+                          Login.Show()
+                          Assert.True(Login.CmdOK.Enabled)
+                          Assert.True(Login.CmdAbbruch.Enabled)
+                          Assert.False(My.MyProject.Forms.FrmHauptform.Visible)
+                      Finally
+                          ProgrammStartParameterHashTable.Remove("m")
+                      End Try
+                  End Sub)
+        Assert.Equal("Der Anmeldename ist noch nicht korrekt.", AlleMeldungen)
+    End Sub
+
+    <Fact>
     Public Sub Unbekannter_Mandant_lässt_den_Login_offen()
         Meldungen.Clear()
         Ausführen(Sub()

@@ -74,12 +74,18 @@ Public Class Schritt5Tests
     <Fact>
     Public Sub Daten_auslesen_kopiert_Tabellen_mit_Unter_SEL_VK_Info_und_Bild()
         Ausführen(Sub()
-                      Dim Haupt = Vorbereiten({"Artikel", "Vorgang"})
+                      Dim Haupt = Vorbereiten({"Artikel", "Vorgang"},
+                                              Sub(Mandant)
+                                                  Tabelle(Mandant, "Artikel").Add(New XElement("Feld", New XAttribute("Name", "Rabatt"), New XAttribute("Typ", "Single")))
+                                                  Satz(Mandant, "Artikel", 1).Add(New XElement("Rabatt", "2.5"))
+                                              End Sub)
                       Haupt.Cmd5_DatenAuslesen.PerformClick()
 
                       Assert.Equal("1,2,3", Wert(Haupt, "ARTIKEL", "SELECT group_concat(ID) FROM (SELECT ID FROM ARTIKEL ORDER BY ID)"))
                       Assert.Equal("Kugelschreiber blau|0|blau|1.2|0.99", Wert(Haupt, "ARTIKEL", "SELECT A.KUBEZ1 || '|' || A.CSPARENTID || '|' || S.SEL1 || '|' || V0.VK0_PREIS || '|' || V1.VK1_PREIS FROM ARTIKEL A JOIN ARTIKELSEL S ON S.CSID = A.CSID JOIN ARTIKELVK0 V0 ON V0.CSID = A.CSID JOIN ARTIKELVK1 V1 ON V1.CSID = A.CSID WHERE A.ID = 1"))
                       Assert.Equal("Kugelschreiber mit blauer Mine." & Environment.NewLine & "Packung zu 10 Stück", Wert(Haupt, "ARTIKEL", "SELECT LANGTEXT FROM ARTIKEL WHERE ID = 1"))
+                      ' a Single keeps its fraction
+                      Assert.Equal(2.5, Wert(Haupt, "ARTIKEL", "SELECT RABATT FROM ARTIKEL WHERE ID = 1"))
                       Assert.StartsWith("{\rtf1", CStr(Wert(Haupt, "ARTIKEL", "SELECT LANGTEXTRTF FROM ARTIKEL WHERE ID = 1")))
                       Assert.Matches("Times.*<strong>blauer</strong>", CStr(Wert(Haupt, "ARTIKEL", "SELECT LANGTEXTHTMLOS FROM ARTIKEL WHERE ID = 1")))
                       Assert.Matches("Arial.*<strong>blauer</strong>", CStr(Wert(Haupt, "ARTIKEL", "SELECT LANGTEXTHTMLMS FROM ARTIKEL WHERE ID = 1")))
@@ -171,6 +177,31 @@ Public Class Schritt5Tests
                       ' append-only: known IDs stay as they are, new ones are added
                       Assert.Equal("1:100.0,2:-6.0,3:12.0", Wert(Haupt, "LAGERBUCH", "SELECT group_concat(ID || ':' || MENGE) FROM (SELECT * FROM LAGERBUCH ORDER BY ID)"))
                       Assert.Contains("Sondertabelle: LAGERBUCH wird nicht zunächst geleert", Protokolltext(True))
+                  End Sub)
+        Assert.Equal("", AlleMeldungen)
+    End Sub
+
+    <Fact>
+    Public Sub Untertabelle_ohne_gültige_Felder_wird_übersprungen()
+        Ausführen(Sub()
+                      Dim Haupt = Vorbereiten({"Vorgang"})
+                      ' büro+ renames the nested table's fields after step 4
+                      BüroPlusÄndern(Sub(Mandant)
+                                         For Each Feld In Tabelle(Mandant, "Vorgang").Element("Tabelle").Elements("Feld")
+                                             Feld.@Name &= "Neu"
+                                         Next
+                                         For Each Inhalt In Tabelle(Mandant, "Vorgang").<Datensatz>.<Position>.<Datensatz>.Elements
+                                             Inhalt.Name = Inhalt.Name.LocalName & "Neu"
+                                         Next
+                                         Tabelle(Mandant, "Vorgang").Element("Tabelle").Element("Index").@Felder = "PosNrNeu"
+                                     End Sub)
+                      Haupt.Cmd5_DatenAuslesen.PerformClick()
+
+                      Assert.Equal(2L, Wert(Haupt, "VORGANG", "SELECT count(*) FROM VORGANG"))
+                      Assert.Equal(0L, Wert(Haupt, "VORGANG", "SELECT count(*) FROM VORGANG_POSITION"))
+                      Assert.Contains("Die Tabelle: VORGANG_POSITION hat keine gültigen Datenfelder zurückgeliefert und wird übersprungen.", Protokolltext(True))
+                      Assert.DoesNotContain("[FEHLER]", Protokolltext(True))
+                      Assert.Equal("fertig", Haupt.LblPBarFortschritt.Text)
                   End Sub)
         Assert.Equal("", AlleMeldungen)
     End Sub
