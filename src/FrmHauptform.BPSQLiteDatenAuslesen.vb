@@ -1089,9 +1089,8 @@ MirrorPruefung:
 
                     BGWProgressData.Art = BGWProgressArt.FORTSCHRITTSANZEIGE
                     BGWProgressData.Rekordanzahl = ParentDATENDataset.RecordCount
-                    ' The constant 10000 must match BlockSizeAusleseInternOffset. Example: the
-                    ' third block with 4000 rows gives 2 * 10000 + 4000 = 24000.
-                    BGWProgressData.Counter = BlockZaehler * 10000 + CSCSIDDatensaetzeGelesenbisschaltZaehler
+                    ' Example: the third block with 4000 rows gives 2 * 10000 + 4000 = 24000.
+                    BGWProgressData.Counter = BlockZaehler * BlockSizeAusleseInternOffset + CSCSIDDatensaetzeGelesenbisschaltZaehler
                     worker.ReportProgress(0, BGWProgressData)
                     BlockZaehler = BlockZaehler + 1
                 Loop

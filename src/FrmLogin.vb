@@ -45,10 +45,10 @@ Public Class FrmLogin
 
         ' Val reads only the leading digits, so "7012" passes, while an empty or non-numeric build
         ' gives 0 and is treated as too old.
-        If Val(csBPVersion) < 6873 Then
+        If Val(csBPVersion) < BPMindestversion Then
             Meldung = "ACHTUNG - Ihre Version vom büro+ ist zu alt." & vbNewLine
             Meldung = Meldung & "Ihr Versionsstand: " & csBPVersion & vbNewLine
-            Meldung = Meldung & "Mindestversionsstand: " & 6873 & vbNewLine
+            Meldung = Meldung & "Mindestversionsstand: " & BPMindestversion & vbNewLine
             Meldung += "Das Programm kann nicht fortgesetzt werden."
             MessageBox.Show(Meldung, "Programmversion zu alt!", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             Programm_beenden()
@@ -136,7 +136,7 @@ Public Class FrmLogin
             CmdOK_Click(Nothing, Nothing)
         Else
             If CheckForUpdate("https://www.allerex.example/Dateien/V5/" & CSProgrammName &
-                              "/" & CSProgrammName & ".php", 1005) Then
+                              "/" & CSProgrammName & ".php", InterneProgrammVersionNummerKurz) Then
                 Meldung = "Eine neue Programmversion ist verfügbar." + vbNewLine + "https://www.allerex.example"
                 MessageBox.Show(Meldung, "Neue Version verfügbar", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
             End If

@@ -344,7 +344,7 @@ Module mdlSQLiteDatenbank
     Public Function SQLiteExistsTable(Tabellenname As String) As Boolean
         Dim RESULTTABLE As Boolean = False
         Dim SQLMASTERAKTIVE As String = "SELECT name FROM sqlite_master WHERE type='table';"
-        If Not SQLiteFillDataset("SHOWTABLES", 100, , SQLMASTERAKTIVE) Then Return False
+        If Not SQLiteFillDataset("SHOWTABLES", SQLiteDataAdapter_ShowTables, , SQLMASTERAKTIVE) Then Return False
 
         For Each ROW As DataRow In SQLiteDataset.Tables("SHOWTABLES").Rows
             If ROW.Item("name").ToString.ToUpper = Tabellenname.ToUpper Then
@@ -873,7 +873,7 @@ Module mdlSQLiteDatenbank
         Dim tabellenNamen As New HashSet(Of String)
         tabellenNamen.Clear()
         Dim sql = "SELECT name FROM sqlite_master WHERE type='table' and name<>'sqlite_sequence' order by name"
-        If Not SQLiteFillDataset("SHOWTABLES", 100, , sql, "SHOWTABLES") Then Return tabellenNamen
+        If Not SQLiteFillDataset("SHOWTABLES", SQLiteDataAdapter_ShowTables, , sql, "SHOWTABLES") Then Return tabellenNamen
 
         For Each tabName As DataRow In SQLiteDataset.Tables("SHOWTABLES").Rows
             tabellenNamen.Add(tabName("name").ToString)
