@@ -579,7 +579,7 @@ Partial Public Class FrmHauptform
             ' bei der Akquirierung hier ein Fehler passiert und die Subtabelle angelegt wird, aber dann kein Eintrag für
             ' das nestdedline-Feld angelegt wird.
             For z = 50 To 0 Step -1
-                If Not SQLiteCheckIfFieldExists("ARTIKELVK" & z.ToString.ToString, "VK" & z.ToString & "_PREIS", Nothing) Then
+                If Not SQLiteCheckIfFieldExists("ARTIKELVK" & z.ToString, "VK" & z.ToString & "_PREIS", Nothing) Then
                     If SQLiteExistsTable("ARTIKELVK" & z.ToString) Then
                         ' Tabelle löschen
                         SQLiteDeleteTable("ARTIKELVK" & z.ToString, Nothing)

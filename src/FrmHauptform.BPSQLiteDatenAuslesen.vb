@@ -83,7 +83,6 @@ Partial Public Class FrmHauptform
         Dim CSCSIDDatensaetzeGelesenbisschaltZaehler As Integer
         Dim BlockZaehler As Integer
         Dim BlockSizeAusleseInternOffset As Short = 10000
-        Dim CSCSIDonData As Object
         Dim OriginalFieldNameList As Array
         Dim AktuellerZeiger As Long
         Dim ZeigerHash As New HashSet(Of Long)
@@ -280,8 +279,7 @@ Partial Public Class FrmHauptform
                 StartzeitBeginnTabellenauslese = Now
                 BGWProgressData.Art = BGWProgressArt.DGVSTATUSMELDUNG
                 BGWProgressData.Rekordanzahl = AnzahlDatensätzeDerTabelle
-                Dim tempint As Integer = ParentDATENDataset.Fields.Count
-                BGWProgressData.Meldung = tempint.ToString '' in Meldung wird die Anzahl der Felder aus büro+ mitgegeben
+                BGWProgressData.Meldung = ParentDATENDataset.Fields.Count.ToString '' in Meldung wird die Anzahl der Felder aus büro+ mitgegeben
                 BGWProgressData.Startzeit = StartzeitBeginnTabellenauslese
 
                 worker.ReportProgress(0, BGWProgressData)
@@ -1077,11 +1075,10 @@ MirrorPruefung:
 
                 Do
                     '' Alle IDs in Blöcken der Größe BlockSizeAusleseInternOffset einlesen.
-                    CSCSIDonData = ParentDATENDataset.ReadFieldListValuesChunk(FieldCount, BlockSizeAusleseInternOffset, CSCSIDDatensaetzeGelesenbisschaltZaehler)
+                    OriginalFieldNameList = ParentDATENDataset.ReadFieldListValuesChunk(FieldCount, BlockSizeAusleseInternOffset, CSCSIDDatensaetzeGelesenbisschaltZaehler)
                     If CSCSIDDatensaetzeGelesenbisschaltZaehler = 0 Then
                         Exit Do
                     End If
-                    OriginalFieldNameList = CSCSIDonData
                     For Zaehler = 0 To CSCSIDDatensaetzeGelesenbisschaltZaehler - 1
                         AktuellerZeiger = CType(OriginalFieldNameList.GetValue(Zaehler), Object())(0) '' ID Wert ist Index Null
                         ZeigerHash.Add(AktuellerZeiger)

@@ -48,8 +48,7 @@ Partial Public Class FrmHauptform
         TxtAuslesenAnzahlDatensatzcounter.Text = "0"
         TxtAuslesenAnzahlDatensätze.Text = Alle_Angehakten_Knoten.Count.ToString
         For Each ICH As String In Alle_Angehakten_Knoten
-            Dim ICH1 = ICH
-            ICH1 = ICH1.ToUpper
+            Dim ICH1 = ICH.ToUpper
 
             ' Names without a backslash are base tables and get their own file; a name such as
             ' "ARTIKEL\ANR" goes into the parent's file ARTIKEL.SQLITE as table ARTIKEL_ANR.

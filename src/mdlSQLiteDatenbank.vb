@@ -692,8 +692,7 @@ Module mdlSQLiteDatenbank
     End Function
     Public Function SQLite_GetGlobaleIndexNummerierung(IndexEndung As String) As Integer
         Dim SQL As String = "Select max(cast(Replace(substr(sqlite_master.name, 4), '" & IndexEndung & "', '') As Integer)) from sqlite_master where sqlite_master.name Like '%" & IndexEndung & "' order by name"
-        Dim Result As Integer = SQLiteGetOneIntegerValue(SQL)
-        Return Result
+        Return SQLiteGetOneIntegerValue(SQL)
     End Function
     ''' <summary>
     ''' With Ist_Nur_IndexNameEndung, the name is matched with LIKE '%ending'. LIKE ignores ASCII
