@@ -2,14 +2,14 @@ Imports System.IO
 
 Public Class FrmEinstReorgSQLite
     Private Sub CmdcsvOrdnerÖffnen_Click(sender As Object, e As EventArgs) Handles CmdcsvOrdnerÖffnen.Click
-        Dim ordnerPath As New System.Diagnostics.ProcessStartInfo
+        Dim OrdnerStartInfo As New System.Diagnostics.ProcessStartInfo
         If Not Directory.Exists(TxtSQLite_CSVExportOrdner.Text) Then
             MessageBox.Show("Das Verzeichnis existiert nicht.")
             Exit Sub
         End If
-        ordnerPath.FileName = TxtSQLite_CSVExportOrdner.Text
-        ordnerPath.WindowStyle = ProcessWindowStyle.Normal
-        Process.Start(ordnerPath)
+        OrdnerStartInfo.FileName = TxtSQLite_CSVExportOrdner.Text
+        OrdnerStartInfo.WindowStyle = ProcessWindowStyle.Normal
+        Process.Start(OrdnerStartInfo)
     End Sub
 
     Private Sub FrmEinstReorgSQLite_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
@@ -214,7 +214,7 @@ Public Class FrmEinstReorgSQLite
         End If
     End Sub
 
-    Private Sub CmdSQLStatement_Click(sender As Object, e As EventArgs) Handles CmdSQLiteStatement.Click
+    Private Sub CmdSQLiteStatement_Click(sender As Object, e As EventArgs) Handles CmdSQLiteStatement.Click
         Dim sqlQuery As String
         Dim sqlStatements() As String
         ' The unlock state lives only in this panel's colour. Only the double-click handler sets

@@ -174,24 +174,24 @@ NÄCHSTE_SCHLEIFE:
     End Sub
 
 
-    Private Sub Cmd2_Auslesen_MouseHover(sender As Object, e As EventArgs) Handles Cmd1_Auslesen.MouseHover
+    Private Sub Cmd1_Auslesen_MouseHover(sender As Object, e As EventArgs) Handles Cmd1_Auslesen.MouseHover
         LblAnleitung.Text = "liest alle Datenbanktabellen von büro+ aus"
     End Sub
 
 
-    Private Sub Cmd3_DatenbankAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd2_DatenbankAnlegen.MouseHover
+    Private Sub Cmd2_DatenbankAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd2_DatenbankAnlegen.MouseHover
         LblAnleitung.Text = "Legt alle Datenbankendateien im angegebenen Ordner an. Sollten die Dateien schon vorhanden sein, werden sie nicht angetastet."
     End Sub
 
-    Private Sub Cmd4_TabellenAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd3_TabellenAnlegen.MouseHover
+    Private Sub Cmd3_TabellenAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd3_TabellenAnlegen.MouseHover
         LblAnleitung.Text = "Legt die angekreuzten Datenbanktabellen in den jeweiligen Datenbankdateien an. Sollten die Tabellen schon vorhanden sein, werden sie nicht angetastet."
     End Sub
 
-    Private Sub Cmd5_FelderAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd4_FelderAnlegen.MouseHover
+    Private Sub Cmd4_FelderAnlegen_MouseHover(sender As Object, e As EventArgs) Handles Cmd4_FelderAnlegen.MouseHover
         LblAnleitung.Text = "Legt die Datenfelder der angekreuzten Datenbanktabellen in den jeweiligen Datenbankdateien an. Sollten die Felder schon vorhanden sein, werden sie nicht angetastet."
     End Sub
 
-    Private Sub Cmd6_FelderAuslesen_MouseHover(sender As Object, e As EventArgs) Handles Cmd5_DatenAuslesen.MouseHover
+    Private Sub Cmd5_DatenAuslesen_MouseHover(sender As Object, e As EventArgs) Handles Cmd5_DatenAuslesen.MouseHover
         LblAnleitung.Text = "Datenbank wird ausgelesen. Bei Datenbanken, die es gestatten weiter zu machen, wird weiter gemacht. Datenbanken, die keine ID Fehler haben werden geleert und komplett neu gefüllt."
     End Sub
 
