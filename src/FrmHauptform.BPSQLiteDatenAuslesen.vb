@@ -35,20 +35,20 @@ Partial Public Class FrmHauptform
         Dim AktuelleTabelleINSQLite As String
         Dim BPFeldname As String
         Dim AktuellerBPTabellenname As String = ""
-        Dim HashSQLiteWert As String
+        Dim SQLiteSpaltenname As String
         Dim InsertHashtable As New Hashtable() '' muss eine Hashtable sein, wegen SQLiteSQL_UpdateOrInsert_Hash
         Dim SELHash As New Hashtable()
         Dim VKHash As New Hashtable() '' für ArtikelVK Preise
         Dim RemoveHash As New HashSet(Of String)
         Dim CSIDLöschwert As Integer
         Dim Schluessel As String
-        Dim ParentTabelleEndaktualisierung As Boolean = False '' gibt an ob man sich in der Haupttabelle befindet
+        Dim IstHaupttabelle As Boolean = False '' gibt an ob man sich in der Haupttabelle befindet
         Dim ParentDATENDataset As AutoDataSet = ParentDataset
         Dim AktuellesBPFeld As String
         Dim AnzahlDatensätzeDerTabelle As Integer ' RecordCount ist Integer
         Dim BGWProgressData As BGWProgress
         BGWProgressData = Nothing
-        Dim AktuellesBPFeldinklusiveAlleTabellen As String = ""
+        Dim Acquirestring As String = ""
         Dim FieldCount As Integer
         Dim ValueList As Array
         Dim CRF As Integer ' CRF = CurrentRowField
@@ -56,10 +56,10 @@ Partial Public Class FrmHauptform
         Dim SQLStatement As String
         Dim Zaehler As Integer = 0
         Dim LtzAendExist As Boolean
-        Dim BadLtzAendExist As Boolean
+        Dim LtzAendIndexExist As Boolean
         Dim AENDDATExist As Boolean
-        Dim CSLastChangeExist As Boolean
-        Dim CurrentSQLCSID As Long
+        Dim IDExist As Boolean
+        Dim CurrentBPID As Long
         Dim CurrentSQLAENDDateTime As Date
         Dim CurrentSQLLastChangeDateTime As Date
         Dim BadDBKey As Boolean
@@ -78,28 +78,28 @@ Partial Public Class FrmHauptform
         Dim AusgewaehlteFelder As String
         Dim Aenderungszeitpunkt As DateTime = Now
         Dim LetzteLtzAendInSQLite As DateTime
-        Dim OffsetBegin As Integer
-        Dim ZU As New Random()
-        Dim CSCSIDDatensaetzeGelesenbisschaltZaehler As Integer
+        Dim Zufallszahl As Integer
+        Dim Zufall As New Random()
+        Dim GelesenImBlock As Integer
         Dim BlockZaehler As Integer
         Dim BlockSizeAusleseInternOffset As Short = 10000
-        Dim OriginalFieldNameList As Array
+        Dim IDBlock As Array
         Dim AktuellerZeiger As Long
         Dim ZeigerHash As New HashSet(Of Long)
         Dim NichtmehrvorhandeneZeigerHASH As New HashSet(Of Long)
-        Dim AktuelleTabelleAllZeigernSQLiteDataTable As DataRow
+        Dim SQLiteIDZeile As DataRow
         Dim AktuelleTabelleinnerhalbderSQLiteDB As String
         Dim ParentTabellenname As String
         Dim ChildTabellenname As String
-        Dim NichtmehrvorhandeneTabellenHash As New HashSet(Of String)
+        Dim NieGeleerteTabellenHash As New HashSet(Of String)
         ' These tables are never cleared. Records whose ID is already in SQLite are skipped,
         ' and new IDs are added, even though the tables have no change date.
-        NichtmehrvorhandeneTabellenHash.Clear()
-        NichtmehrvorhandeneTabellenHash.Add("EREIGNISPROTOKOLL")
-        NichtmehrvorhandeneTabellenHash.Add("LAGERBUCH")
-        NichtmehrvorhandeneTabellenHash.Add("PROTOKOLLE")
-        NichtmehrvorhandeneTabellenHash.Add("VORGANGPOSITION")
-        NichtmehrvorhandeneTabellenHash.Add("VORGANGPOSITIONARCHIV")
+        NieGeleerteTabellenHash.Clear()
+        NieGeleerteTabellenHash.Add("EREIGNISPROTOKOLL")
+        NieGeleerteTabellenHash.Add("LAGERBUCH")
+        NieGeleerteTabellenHash.Add("PROTOKOLLE")
+        NieGeleerteTabellenHash.Add("VORGANGPOSITION")
+        NieGeleerteTabellenHash.Add("VORGANGPOSITIONARCHIV")
 
         ' The path is turned into the SQLite table name, for example "Vorgang/Position" gives
         ' "VORGANG_POSITION". From here on Aufruftabelle keeps the underscores and the
@@ -107,29 +107,29 @@ Partial Public Class FrmHauptform
         Aufruftabelle = Aufruftabelle.Replace("/", "_")
         AktuelleTabelleINSQLite = Aufruftabelle.ToUpper
 
-        CSLastChangeExist = False
+        IDExist = False
         AENDDATExist = False
         LtzAendExist = False
-        BadLtzAendExist = False
+        LtzAendIndexExist = False
         BadDBKey = False '' true = Datensatz gibt es schon --> nested Tabellen werden übersprungen
 
         If CSParentID = 0 Then
             '' eigener Zweig für Haupttabelle (Parent)
             Try
                 ParentDATENDataset = ParentDataset
-                ParentTabelleEndaktualisierung = True
+                IstHaupttabelle = True
                 AktuellerBPTabellenname = ParentDATENDataset.Name.ToUpper
 
-                ' CSLastChangeExist only shows that an "ID" field can be read. A missing field
+                ' IDExist shows whether an "ID" field can be read. A missing field
                 ' raises the exception and the flag stays False.
                 Try
                     '' hier wird versucht ob es ein "ID" Feld gibt
-                    CurrentSQLCSID = ParentDATENDataset.Fields("ID").Value
-                    CSLastChangeExist = True
+                    CurrentBPID = ParentDATENDataset.Fields("ID").Value
+                    IDExist = True
                 Catch ex As Exception
                 End Try
 
-                If CSLastChangeExist = True Then
+                If IDExist = True Then
                     Try
                         CurrentSQLLastChangeDateTime = ParentDATENDataset.Fields("LTZAEND").Value
                         LtzAendExist = True
@@ -143,9 +143,9 @@ Partial Public Class FrmHauptform
                         '' Nur wenn es in büro+ auch einen Index für LtzAend gibt, kann mit einer Range auf LtzAend gearbeitet werden.
                         For Each Index As AutoIndex In ParentDATENDataset.Indices
                             ' A range on LtzAend can only be set when büro+ has an index with
-                            ' this name, so BadLtzAendExist decides whether the range is used.
+                            ' this name, so LtzAendIndexExist decides whether the range is used.
                             If Index.Name.ToLower = "ltzaend" Then
-                                BadLtzAendExist = True
+                                LtzAendIndexExist = True
                             End If
                         Next
                     Catch ex As Exception
@@ -170,7 +170,7 @@ Partial Public Class FrmHauptform
                 ' therefore emptied and read again in full, except for the append-only tables.
                 If (LtzAendExist = False) And (AENDDATExist = False) Then
                     ''  Keine Datumsfelder verfügbar
-                    If NichtmehrvorhandeneTabellenHash.Contains(AktuellerBPTabellenname) Then
+                    If NieGeleerteTabellenHash.Contains(AktuellerBPTabellenname) Then
                         AusgewaehlteFelder = "Select ID from '" & AktuelleTabelleINSQLite & "';"
                         SQLiteFillDataset("BESTANDSDATEN", 17, "", AusgewaehlteFelder, "", Nothing, Nothing)
                         Protokoll.WriteEntry("Sondertabelle: " & AktuellerBPTabellenname & " wird nicht zunächst geleert sondern immer nur erweitert.", Enumlog.Common)
@@ -205,11 +205,11 @@ Partial Public Class FrmHauptform
         Else
             '' Zweig für jede Nested Table
             Try
-                ' For nested tables CSLastChangeExist and the date flags stay False. Their
+                ' For nested tables IDExist and the date flags stay False. Their
                 ' records are therefore never skipped as unchanged and take no part in the
                 ' mirror check.
                 ParentDATENDataset = AusleseDataset
-                ParentTabelleEndaktualisierung = False
+                IstHaupttabelle = False
             Catch ex As Exception
             End Try
         End If
@@ -226,7 +226,7 @@ Partial Public Class FrmHauptform
         ' BESTANDSDATEN. Only the büro+ side is read in full.
         If OptionOhneLtzAend Then
             Protokoll.WriteEntry("Es soll nicht nach LtzAend geprüft werden - es werden nun alle Datensätze der Tabelle neu gescannt.", Enumlog.Common)
-        ElseIf BadLtzAendExist Then
+        ElseIf LtzAendIndexExist Then
             '' Es werden nur die Datensätze ausgelesen, die seit dem letzten LtzAend in der SQLite Tabelle geändert wurden.
             '' der Index wird mit Rangebedingungen verkleinert
             AusgewaehlteFelder = "select max(strftime('%Y-%m-%d %H:%M:%S', LTZAEND)) as LtzAend from '" & AktuelleTabelleINSQLite & "';"
@@ -259,7 +259,7 @@ Partial Public Class FrmHauptform
             ' Progress and the demo limit are based on this number.
             AnzahlDatensätzeDerTabelle = ParentDATENDataset.RecordCount
             Try
-                If ParentTabelleEndaktualisierung Then
+                If IstHaupttabelle Then
                     Protokoll.WriteEntry("Tabelle: " & ParentDATENDataset.Name & " wird ausgelesen - " & AnzahlDatensätzeDerTabelle & " Datensätze", Enumlog.Common)
                 Else
                     Protokoll.WriteEntry("    nested Tabelle: " & ParentDATENDataset.Name & " wird ausgelesen - " & AnzahlDatensätzeDerTabelle & " Datensätze --> " & Aufruftabelle, Enumlog.Common)
@@ -275,7 +275,7 @@ Partial Public Class FrmHauptform
 
         ' With zero records the loop is skipped, but the mirror check below still runs.
         If Not AnzahlDatensätzeDerTabelle = 0 Then
-            If ParentTabelleEndaktualisierung Then
+            If IstHaupttabelle Then
                 StartzeitBeginnTabellenauslese = Now
                 BGWProgressData.Art = BGWProgressArt.DGVSTATUSMELDUNG
                 BGWProgressData.Rekordanzahl = AnzahlDatensätzeDerTabelle
@@ -288,12 +288,12 @@ Partial Public Class FrmHauptform
             Try
                 ' Without an entry in SQLTabname_Acquirestring_Hash the table is not read at
                 ' all. The jump to Fertig also skips the mirror check.
-                AktuellesBPFeldinklusiveAlleTabellen = SQLTabname_Acquirestring_Hash.Item(AktuelleTabelleINSQLite).ToString
+                Acquirestring = SQLTabname_Acquirestring_Hash.Item(AktuelleTabelleINSQLite).ToString
             Catch ex As Exception
                 Protokoll.WriteEntry("Keine lesbaren Datenfelder in der Tabelle gefunden." & ex.Message, Enumlog.Common)
-                AktuellesBPFeldinklusiveAlleTabellen = ""
+                Acquirestring = ""
             End Try
-            If AktuellesBPFeldinklusiveAlleTabellen = "" Then
+            If Acquirestring = "" Then
                 GoTo Fertig
             End If
 
@@ -303,17 +303,17 @@ Partial Public Class FrmHauptform
             GEFelderHash.Clear()
             '' GEFelderHash ist eine HashTabelle, die als Key die Platzierung und als Value den büro+ Feldnamen hat
             '' Diese Hashtable ist nötig um schneller als mit foreach arbeiten zu können.
-            For Each RowOfEntrySchaltwerte As DictionaryEntry In SQLTabNameBPFeldname_Platzierung_Hash
+            For Each PlatzierungEintrag As DictionaryEntry In SQLTabNameBPFeldname_Platzierung_Hash
                 '' Key for SQLTabNameBPFeldname_Platzierung_Hash = AktuelleTabelleINSQLite & ":" + BPFeldname
-                If RowOfEntrySchaltwerte.Key.ToString.ToUpper.StartsWith(AktuelleTabelleINSQLite & ":") Then
+                If PlatzierungEintrag.Key.ToString.ToUpper.StartsWith(AktuelleTabelleINSQLite & ":") Then
                     ' The key has the form "TABLE:Field", so everything after the first colon
                     ' is the field name, for example "ARTIKEL:ArtNr" gives "ArtNr".
-                    BPFeldname = Mid(RowOfEntrySchaltwerte.Key.ToString, InStr(RowOfEntrySchaltwerte.Key.ToString, ":") + 1)
-                    GEFelderHash.Add(RowOfEntrySchaltwerte.Value, BPFeldname)
+                    BPFeldname = Mid(PlatzierungEintrag.Key.ToString, InStr(PlatzierungEintrag.Key.ToString, ":") + 1)
+                    GEFelderHash.Add(PlatzierungEintrag.Value, BPFeldname)
                 End If
             Next
 
-            If ParentTabelleEndaktualisierung Then
+            If IstHaupttabelle Then
                 BGWProgressData.Art = BGWProgressArt.FORTSCHRITTSANZEIGE
                 BGWProgressData.Rekordanzahl = AnzahlDatensätzeDerTabelle
                 BGWProgressData.Counter = 1
@@ -323,7 +323,7 @@ Partial Public Class FrmHauptform
             End If
 
             '' hier wird die AcquireList (also die Zugriffsliste für die Spalten) aufgebaut
-            FieldCount = ParentDATENDataset.AcquireFieldList(AktuellesBPFeldinklusiveAlleTabellen)
+            FieldCount = ParentDATENDataset.AcquireFieldList(Acquirestring)
 
             If FieldCount = -1 Then
                 Protokoll.WriteEntry("  !!  Die Tabelle: " & AktuelleTabelleINSQLite & " hat keine gültigen Datenfelder zurückgeliefert und wird übersprungen.", Enumlog.Common)
@@ -342,57 +342,57 @@ Partial Public Class FrmHauptform
                     ' not read.
                     ValueList = ParentDATENDataset.ReadFieldListValues(FieldCount)
                 Catch ex As Exception
-                    Protokoll.WriteErrorEntry(ex.Message & " Ein Fehler ist aufgetreten beim Einlesen des Datensatzes. Datensatz wird übersprungen. BPAcquireList:" & FieldCount.ToString & " Acquirestring: " & AktuellesBPFeldinklusiveAlleTabellen)
-                    GoTo NÄchsterDatensatz
+                    Protokoll.WriteErrorEntry(ex.Message & " Ein Fehler ist aufgetreten beim Einlesen des Datensatzes. Datensatz wird übersprungen. BPAcquireList:" & FieldCount.ToString & " Acquirestring: " & Acquirestring)
+                    GoTo NächsterDatensatz
                 End Try
 
-                If ParentTabelleEndaktualisierung Then
+                If IstHaupttabelle Then
                     Protokoll.WriteEntry("Datensatz: " & StatusZählerAnzahlEinträgeInZielDatei.ToString & " / " & AnzahlDatensätzeDerTabelle, Enumlog.Common)
                 Else
                     Protokoll.WriteEntry("    nested Datensatz: " & StatusZählerAnzahlEinträgeInZielDatei.ToString & " / " & AnzahlDatensätzeDerTabelle, Enumlog.Common)
                 End If
 
                 ' Append-only tables skip any ID that already exists, whatever its content.
-                If NichtmehrvorhandeneTabellenHash.Contains(AktuellerBPTabellenname) Then
+                If NieGeleerteTabellenHash.Contains(AktuellerBPTabellenname) Then
                     '' in diesen Tabellen werden alle Datensätze beibehalten
-                    CurrentSQLCSID = ParentDATENDataset.Fields("ID").Value
-                    If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentSQLCSID).Length > 0 Then
-                        Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentSQLCSID.ToString & " gibt es schon (ID)", Enumlog.Common)
+                    CurrentBPID = ParentDATENDataset.Fields("ID").Value
+                    If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentBPID).Length > 0 Then
+                        Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentBPID.ToString & " gibt es schon (ID)", Enumlog.Common)
                         BadDBKey = True
                         GoTo BadDBKeyExit
                     End If
-                ElseIf CSLastChangeExist And (AENDDATExist Or LtzAendExist) Then
+                ElseIf IDExist And (AENDDATExist Or LtzAendExist) Then
                     '' Wenn ein Datensatz in büro+ geändert wurde, dann ändert sich auch LtzAend bzw. AendDat.
                     '' Unveränderte Datensätze werden übersprungen, geänderte werden in SQLite gelöscht und neu eingefügt.
-                    CurrentSQLCSID = ParentDATENDataset.Fields("ID").Value
+                    CurrentBPID = ParentDATENDataset.Fields("ID").Value
                     If LtzAendExist Then
                         CurrentSQLLastChangeDateTime = ParentDATENDataset.Fields("LTZAEND").Value
 
                         ' Both sides are formatted to whole seconds, so an equal text means
                         ' the record has not changed since the last run.
-                        If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentSQLCSID & " AND LtzAend='" & Format(CurrentSQLLastChangeDateTime, "yyyy-MM-dd HH:mm:ss") & "'").Length > 0 Then
-                            Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentSQLCSID.ToString & " gibt es schon (ID + LtzAend)", Enumlog.Common)
+                        If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentBPID & " AND LtzAend='" & Format(CurrentSQLLastChangeDateTime, "yyyy-MM-dd HH:mm:ss") & "'").Length > 0 Then
+                            Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentBPID.ToString & " gibt es schon (ID + LtzAend)", Enumlog.Common)
                             BadDBKey = True
                             GoTo BadDBKeyExit
                         End If
                     Else
                         CurrentSQLAENDDateTime = ParentDATENDataset.Fields("AENDDAT").Value
-                        If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentSQLCSID & " AND AendDat='" & Format(CurrentSQLAENDDateTime, "yyyy-MM-dd HH:mm:ss") & "'").Length > 0 Then
+                        If SQLiteDataset.Tables("BESTANDSDATEN").Select("ID=" & CurrentBPID & " AND AendDat='" & Format(CurrentSQLAENDDateTime, "yyyy-MM-dd HH:mm:ss") & "'").Length > 0 Then
                             '' wenn der Datensatz schon vorhanden ist.
-                            Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentSQLCSID.ToString & " gibt es schon (ID + AendDat)", Enumlog.Common)
+                            Protokoll.WriteEntry("Den Datensatz mit der ID: " & CurrentBPID.ToString & " gibt es schon (ID + AendDat)", Enumlog.Common)
                             BadDBKey = True
                             GoTo BadDBKeyExit
                         End If
                     End If
 
-                    SQLStatement = "Select CSID from '" & AktuelleTabelleINSQLite & "' where ID = " & CurrentSQLCSID.ToString & ";"
+                    SQLStatement = "Select CSID from '" & AktuelleTabelleINSQLite & "' where ID = " & CurrentBPID.ToString & ";"
                     '' wenn es den Datensatz in SQLite schon gibt, muss er gelöscht werden
                     CSIDLöschwert = SQLiteGetOneIntegerValue(SQLStatement, 0, Nothing)
                     ' The default 0 means no row exists with this ID, so there is nothing to
                     ' delete.
                     If CSIDLöschwert > 0 Then
                         '' Löschen nach ID
-                        SQLStatement = "Delete from '" & AktuelleTabelleINSQLite & "' where ID = " & CurrentSQLCSID.ToString & ";"
+                        SQLStatement = "Delete from '" & AktuelleTabelleINSQLite & "' where ID = " & CurrentBPID.ToString & ";"
                         SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                         ' The SEL table may not exist for this table. The error is ignored.
                         Try
@@ -438,13 +438,13 @@ Partial Public Class FrmHauptform
                     If Not BPFeldname = "" Then
                         ' Dots are not allowed in the column name, so "A.B" is stored in the
                         ' column "A_B".
-                        HashSQLiteWert = BPFeldname.Replace(".", "_")
+                        SQLiteSpaltenname = BPFeldname.Replace(".", "_")
 
                         If BPFeldname.EndsWith("CSRTF") Then
                             AktuellesBPFeld = "INFO"
                             ' Example: "TEXTCSRTF" becomes the column "TEXTRTF". The two HTML
                             ' columns below then become "TEXTHTMLOS" and "TEXTHTMLMS".
-                            HashSQLiteWert = Strings.Left(HashSQLiteWert, Len(HashSQLiteWert) - 5) & "RTF"
+                            SQLiteSpaltenname = Strings.Left(SQLiteSpaltenname, Len(SQLiteSpaltenname) - 5) & "RTF"
                         Else
                             Try
                                 AktuellesBPFeld = AlleTabellen_mitAllenFeldernBPNamenHash.Item(Aufruftabelle & ":" & BPFeldname).ToString ' Gibt den Feldtyp aus... z.B.: UNICODESTRING...
@@ -460,47 +460,47 @@ Partial Public Class FrmHauptform
                         ' not caught here.
                         Select Case AktuellesBPFeld
                             Case "DOUBLE", "SINGLE"
-                                InsertHashtable.Add(HashSQLiteWert, DoubleNOTDBNull(ValueList.GetValue(CRF), 0))
+                                InsertHashtable.Add(SQLiteSpaltenname, DoubleNOTDBNull(ValueList.GetValue(CRF), 0))
                             Case "BOOLEAN"
-                                InsertHashtable.Add(HashSQLiteWert, BooleanNotDBnull(ValueList.GetValue(CRF), False))
+                                InsertHashtable.Add(SQLiteSpaltenname, BooleanNotDBnull(ValueList.GetValue(CRF), False))
                             Case "INFO"
                                 RTFText = StringNOTDBNull(ValueList.GetValue(CRF), "")
-                                InsertHashtable.Add(HashSQLiteWert, RTFText) '' die Basisdbspalte
+                                InsertHashtable.Add(SQLiteSpaltenname, RTFText) '' die Basisdbspalte
 
-                                If HashSQLiteWert.EndsWith("RTF") Then
+                                If SQLiteSpaltenname.EndsWith("RTF") Then
                                     '' zusätzlich wird der Text als HTML in zwei Varianten abgelegt
-                                    HashSQLiteWert = Strings.Left(HashSQLiteWert, HashSQLiteWert.Length - 3) & "HTMLOS"
+                                    SQLiteSpaltenname = Strings.Left(SQLiteSpaltenname, SQLiteSpaltenname.Length - 3) & "HTMLOS"
                                     Try
                                         RTFHTMLText = ConvertRTF2HTML(RTFText, False)
                                     Catch ex As Exception
                                         RTFHTMLText = ""
                                     End Try
-                                    InsertHashtable.Add(HashSQLiteWert, RTFHTMLText)
-                                    HashSQLiteWert = Strings.Left(HashSQLiteWert, HashSQLiteWert.Length - 6) & "HTMLMS"
+                                    InsertHashtable.Add(SQLiteSpaltenname, RTFHTMLText)
+                                    SQLiteSpaltenname = Strings.Left(SQLiteSpaltenname, SQLiteSpaltenname.Length - 6) & "HTMLMS"
                                     Try
                                         RTFHTMLText = ConvertRTF2HTML(RTFText, True)
                                     Catch ex As Exception
                                         RTFHTMLText = ""
                                     End Try
-                                    InsertHashtable.Add(HashSQLiteWert, RTFHTMLText)
+                                    InsertHashtable.Add(SQLiteSpaltenname, RTFHTMLText)
                                 End If
                             Case "STRING", "GUID"
-                                InsertHashtable.Add(HashSQLiteWert, StringNOTDBNull(ValueList.GetValue(CRF), ""))
+                                InsertHashtable.Add(SQLiteSpaltenname, StringNOTDBNull(ValueList.GetValue(CRF), ""))
                             ' BYTE, STRINGLIST and DOKUMENT add no value. The column is left
                             ' out of the insert, and document content is handled separately
                             ' through CSDATA.
                             Case "BYTE"
 
                             Case "DATE", "DATETIME", "TIME"
-                                InsertHashtable.Add(HashSQLiteWert, DateNOTDBNull(ValueList.GetValue(CRF), #1/1/1900#))
+                                InsertHashtable.Add(SQLiteSpaltenname, DateNOTDBNull(ValueList.GetValue(CRF), #1/1/1900#))
                             Case "INTEGER", "SMALLINT"
-                                InsertHashtable.Add(HashSQLiteWert, IntegerNotDBNull(ValueList.GetValue(CRF), 0))
+                                InsertHashtable.Add(SQLiteSpaltenname, IntegerNotDBNull(ValueList.GetValue(CRF), 0))
                             Case "AUTOINC", "INT64"
-                                InsertHashtable.Add(HashSQLiteWert, LongNotDBNull(ValueList.GetValue(CRF), 0))
+                                InsertHashtable.Add(SQLiteSpaltenname, LongNotDBNull(ValueList.GetValue(CRF), 0))
                             Case "UNICODESTRING"
-                                InsertHashtable.Add(HashSQLiteWert, StringNOTDBNull(ValueList.GetValue(CRF), ""))
+                                InsertHashtable.Add(SQLiteSpaltenname, StringNOTDBNull(ValueList.GetValue(CRF), ""))
                             Case "MODIFYLSN", "INSERTLSN", "REFNR"
-                                InsertHashtable.Add(HashSQLiteWert, StringNOTDBNull(ValueList.GetValue(CRF), ""))
+                                InsertHashtable.Add(SQLiteSpaltenname, StringNOTDBNull(ValueList.GetValue(CRF), ""))
                             Case "STRINGLIST"
 
                             Case "BILD"
@@ -508,8 +508,8 @@ Partial Public Class FrmHauptform
                                 TempfileName = TempOrdner & "\BPBild"
                                 ' Random.Next gives 1000 to 99999, for example
                                 ' "BPBild4711.jpg". The upper bound is excluded.
-                                OffsetBegin = ZU.Next(1000, 100000)
-                                TempfileName = TempfileName & OffsetBegin.ToString
+                                Zufallszahl = Zufall.Next(1000, 100000)
+                                TempfileName = TempfileName & Zufallszahl.ToString
 
                                 Try
                                     CurrentBPImageObject = ParentDATENDataset.Fields(BPFeldname).GetEditObject(EditTyp.FieldEditObjectImage)
@@ -701,7 +701,7 @@ Partial Public Class FrmHauptform
                                     ' If the image could not be saved, reading the file fails,
                                     ' the error is logged and the column is left out.
                                     BinaryContent = ConvertImage2ByteArray(TempfileName)
-                                    InsertHashtable.Add(HashSQLiteWert, BinaryContent)
+                                    InsertHashtable.Add(SQLiteSpaltenname, BinaryContent)
                                 Catch ex As Exception
                                     Protokoll.WriteEntry("Bild: Binärdatei konnte nicht verarbeitet werden: " & TempfileName & " " & ex.Message, Enumlog.Common)
                                 End Try
@@ -816,8 +816,8 @@ TabellenDurchlaufEnde:
                         If MasterExistsinBP Then
                             '' lokale Temp Datei für die Dokumentdaten
                             TempfileName = TempOrdner & "\BPDatei"
-                            OffsetBegin = ZU.Next(1000, 100000)
-                            TempfileName = TempfileName & OffsetBegin.ToString
+                            Zufallszahl = Zufall.Next(1000, 100000)
+                            TempfileName = TempfileName & Zufallszahl.ToString
                             TempfileName = TempfileName & StringNOTDBNull(ParentDATENDataset.Fields("Ext").Value, "")
 
                             ' If an old file with the same name cannot be deleted, no content
@@ -988,15 +988,15 @@ BadDBKeyExit:
                         ' False, the remaining nested datasets of this record are skipped.
                         If Not BPSQLiteDatenAuslesen(Aufruftabelle & "/" & NestedDataset.Name, ParentDATENDataset, ParentDATENDataset.NestedDataSets.Item(NestedDataset.Name), NeueCSIDFORCHILD, 0, worker) Then
                             Protokoll.WriteEntry("Der Aufruf der Nested Tabelle wurde nicht mit OK zurückgegeben. Weitere Nested Tabellen werden nicht mehr aufgerufen: " & Aufruftabelle & "/" & NestedDataset.Name, Enumlog.Common)
-                            GoTo NÄchsterDatensatz
+                            GoTo NächsterDatensatz
                         End If
                     Next
                 End If
-NÄchsterDatensatz:
+NächsterDatensatz:
                 ' Cancelling is honoured only at main table level, between two records. Nested
                 ' calls never reach Abbruch, so they always return True and a started record
                 ' is finished with all of its nested tables.
-                If worker.CancellationPending And ParentTabelleEndaktualisierung Then
+                If worker.CancellationPending And IstHaupttabelle Then
                     If worker.CancellationPending Then
                         Protokoll.WriteEntry("BPSQLiteDatenAuslesen: Abbruch wurde geklickt - Cancel ird ausgeführt.", Enumlog.Common)
                     End If
@@ -1021,7 +1021,7 @@ NÄchsterDatensatz:
                     End If
                 End If
 
-                If ParentTabelleEndaktualisierung Then
+                If IstHaupttabelle Then
                     BGWProgressData.Art = BGWProgressArt.FORTSCHRITTSANZEIGE
                     BGWProgressData.Rekordanzahl = AnzahlDatensätzeDerTabelle
                     BGWProgressData.Counter = StatusZählerAnzahlEinträgeInZielDatei
@@ -1038,12 +1038,12 @@ MirrorPruefung:
         '' Mirror: Datensätze, die es in büro+ nicht mehr gibt, werden aus der SQLite Tabelle entfernt.
         If OptionMirror = False Then
             Protokoll.WriteEntry("Mirror ist nicht aktiv - es wird nicht geprüft, ob die ausgelesenen Tabellen evtl. mehr Datensätze enthalten als aktuell im büro+ sind.", Enumlog.Common)
-        ElseIf Not CSLastChangeExist Then
+        ElseIf Not IDExist Then
             Protokoll.WriteEntry("Mirror ist aktiv, aber diese Tabelle hat keinen ID Wert - wurde daher ohnehin komplett neu eingelesen - ein Prüfen, welche Datensätze es nicht mehr gibt ist somit überflüssig.", Enumlog.Common)
         Else
             If (LtzAendExist = False) And (AENDDATExist = False) Then
                 '' Tabellen ohne Datumsfelder wurden komplett neu eingelesen, eine Prüfung ist daher unnötig.
-                If NichtmehrvorhandeneTabellenHash.Contains(AktuellerBPTabellenname) Then
+                If NieGeleerteTabellenHash.Contains(AktuellerBPTabellenname) Then
                     Protokoll.WriteEntry("Sonderfall Tabelle: " & AktuellerBPTabellenname & " Mirror wird geprüft.", Enumlog.Common)
                 Else
                     Protokoll.WriteEntry("Bei dieser Tabelle wurden alle Datensätze zunächst gelöscht und neu eingelesen. Ein Mirror kann es hier nicht geben.", Enumlog.Common)
@@ -1051,14 +1051,14 @@ MirrorPruefung:
                 End If
             End If
 
-            If ParentTabelleEndaktualisierung = False Then
+            If IstHaupttabelle = False Then
                 Protokoll.WriteEntry("Keine Haupttabelle (sondern nested), die aktuell bearbeitet wird, daher wird die ID Prüfung hier übersprungen.", Enumlog.Common)
             Else
                 ' The field list is reduced to the ID, so index 0 of each returned row holds
                 ' the ID value.
                 FieldCount = ParentDATENDataset.AcquireFieldList("ID:Integer,ID:Integer")
 
-                CSCSIDDatensaetzeGelesenbisschaltZaehler = 0
+                GelesenImBlock = 0
                 BlockZaehler = 0
                 ZeigerHash.Clear()
                 ' The range must be cancelled here. With a LtzAend range still active, only
@@ -1075,19 +1075,19 @@ MirrorPruefung:
 
                 Do
                     '' Alle IDs in Blöcken der Größe BlockSizeAusleseInternOffset einlesen.
-                    OriginalFieldNameList = ParentDATENDataset.ReadFieldListValuesChunk(FieldCount, BlockSizeAusleseInternOffset, CSCSIDDatensaetzeGelesenbisschaltZaehler)
-                    If CSCSIDDatensaetzeGelesenbisschaltZaehler = 0 Then
+                    IDBlock = ParentDATENDataset.ReadFieldListValuesChunk(FieldCount, BlockSizeAusleseInternOffset, GelesenImBlock)
+                    If GelesenImBlock = 0 Then
                         Exit Do
                     End If
-                    For Zaehler = 0 To CSCSIDDatensaetzeGelesenbisschaltZaehler - 1
-                        AktuellerZeiger = CType(OriginalFieldNameList.GetValue(Zaehler), Object())(0) '' ID Wert ist Index Null
+                    For Zaehler = 0 To GelesenImBlock - 1
+                        AktuellerZeiger = CType(IDBlock.GetValue(Zaehler), Object())(0) '' ID Wert ist Index Null
                         ZeigerHash.Add(AktuellerZeiger)
                     Next
 
                     BGWProgressData.Art = BGWProgressArt.FORTSCHRITTSANZEIGE
                     BGWProgressData.Rekordanzahl = ParentDATENDataset.RecordCount
                     ' Example: the third block with 4000 rows gives 2 * 10000 + 4000 = 24000.
-                    BGWProgressData.Counter = BlockZaehler * BlockSizeAusleseInternOffset + CSCSIDDatensaetzeGelesenbisschaltZaehler
+                    BGWProgressData.Counter = BlockZaehler * BlockSizeAusleseInternOffset + GelesenImBlock
                     worker.ReportProgress(0, BGWProgressData)
                     BlockZaehler = BlockZaehler + 1
                 Loop
@@ -1101,10 +1101,10 @@ MirrorPruefung:
                 worker.ReportProgress(0, BGWProgressData)
 
                 Zaehler = 0
-                For Each AktuelleTabelleAllZeigernSQLiteDataTable In SQLiteDataset.Tables("ALLEIDS").Rows
+                For Each SQLiteIDZeile In SQLiteDataset.Tables("ALLEIDS").Rows
                     ' Every SQLite ID that büro+ no longer returns is marked for deletion.
-                    If Not ZeigerHash.Contains(CLng(AktuelleTabelleAllZeigernSQLiteDataTable("ID"))) Then
-                        NichtmehrvorhandeneZeigerHASH.Add(CLng(AktuelleTabelleAllZeigernSQLiteDataTable("ID")))
+                    If Not ZeigerHash.Contains(CLng(SQLiteIDZeile("ID"))) Then
+                        NichtmehrvorhandeneZeigerHASH.Add(CLng(SQLiteIDZeile("ID")))
                     End If
                     Zaehler = Zaehler + 1
                     If Zaehler Mod 100 = 0 Then
@@ -1159,8 +1159,8 @@ MirrorPruefung:
                     ' direct parent only. Grandchild rows lose their parent only when the
                     ' child rows are deleted, so they are caught in this pass only if the
                     ' child table comes first in the row order.
-                    For Each AktuelleTAbellerow As DataRow In SQLiteDataset.Tables("ALLETABELLEN").Rows
-                        AktuelleTabelleinnerhalbderSQLiteDB = AktuelleTAbellerow("Name").ToString
+                    For Each AktuelleTabellenzeile As DataRow In SQLiteDataset.Tables("ALLETABELLEN").Rows
+                        AktuelleTabelleinnerhalbderSQLiteDB = AktuelleTabellenzeile("Name").ToString
 
                         If AktuelleTabelleinnerhalbderSQLiteDB.StartsWith(AktuelleTabelleINSQLite) Then
                             If CountChars(AktuelleTabelleinnerhalbderSQLiteDB, "_") Then
