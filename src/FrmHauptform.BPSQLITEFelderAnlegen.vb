@@ -23,7 +23,7 @@ Partial Public Class FrmHauptform
         Dim FieldInfo As String
         Dim BP_Tabname As String = ""
 
-        Dim NeuerTabellenname As String = ""
+        Dim SQLStatement As String = ""
 
         Dim KeinArrayIndex As Boolean = False
         Dim BPTabname_Mainname As String
@@ -189,7 +189,7 @@ Partial Public Class FrmHauptform
             ' "SEL1_NAME". Two fields that map to the same name make the Add to the type table
             ' throw.
             FBFieldname = BPFieldname.Replace(".", "_").ToUpper
-            NeuerTabellenname = ""
+            SQLStatement = ""
 
             ' unterschied für sel1 und vkX -felder; dies wird in der Tablellennanemvariable zusammengebaut
 
@@ -203,7 +203,7 @@ Partial Public Class FrmHauptform
                     BPFieldname.ToUpper.StartsWith("SEL8") Or
                     BPFieldname.ToUpper.StartsWith("SEL9") Then
                 ' Sel-Tabelle als Ziel
-                NeuerTabellenname = "Alter Table '" & BP_Tabname & "SEL" & "' "
+                SQLStatement = "Alter Table '" & BP_Tabname & "SEL" & "' "
 
             Else
                 'Standard bzw. VK Sonderfall
@@ -218,16 +218,16 @@ Partial Public Class FrmHauptform
                         If BPFieldname.ToUpper.StartsWith("VK" & z.ToString) Then
                             'kein SEL-Feld
                             ' Im Artikel die Tabename dynamisch ermitteln 
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "VK" & z.ToString & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "VK" & z.ToString & "' "
                             'Break out of the For-loop
                             Exit For
                         End If
                     Next
                 End If
                 ' nach dem zusätzlichen Artikelteil die Tabellenänderung ausprobieren
-                If NeuerTabellenname = "" Then
+                If SQLStatement = "" Then
                     ' kein Eintrag bedeutet, dass es das Standard-Feld ist
-                    NeuerTabellenname = "Alter Table '" & BP_Tabname & "' "
+                    SQLStatement = "Alter Table '" & BP_Tabname & "' "
                 End If
 
             End If
@@ -262,8 +262,8 @@ Partial Public Class FrmHauptform
                     ' already exist get no new description row, but they still get type and size
                     ' updates below.
                     If Not AlleFelder.Contains(FBFieldname) Then
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "INTEGER;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "INTEGER;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                         BP_Field_descriptions_Hash.Add(FBFieldname, FieldInfo)
                     End If
 
@@ -289,12 +289,12 @@ Partial Public Class FrmHauptform
                         ' e.g. 40 -> TEXT(40). SQLite does not enforce the length and gives both
                         ' forms text affinity.
                         If BP_Dataset_Field.Size = 0 Or BP_Dataset_Field.FieldType.ToString.ToUpper = "DATETIME" Then
-                            NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "TEXT;"
+                            SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "TEXT;"
                         Else
-                            NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "TEXT(" & BP_Dataset_Field.Size.ToString & ");"
+                            SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "TEXT(" & BP_Dataset_Field.Size.ToString & ");"
                         End If
 
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                         BP_Field_descriptions_Hash.Add(FBFieldname, FieldInfo)
 
                     End If
@@ -321,8 +321,8 @@ Partial Public Class FrmHauptform
                         ' SQLite ALTER TABLE adds one column per statement. That is why each
                         ' variant column below rebuilds the ALTER prefix before adding its own
                         ' clause.
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "TEXT;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "TEXT;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
 
                         'RTF-Version des Feldes
                         If FBFieldname.ToUpper.StartsWith("SEL1") Or
@@ -335,17 +335,17 @@ Partial Public Class FrmHauptform
                             FBFieldname.ToUpper.StartsWith("SEL8") Or
                             FBFieldname.ToUpper.StartsWith("SEL9") Then
                             ' Sel-Tabelle als Ziel
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "SEL" & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "SEL" & "' "
 
                         Else
                             'Standard bzw. VK Sonderfall
                             '--------------------------------
 
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "' "
 
                         End If
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "RTF" & "' " & "TEXT;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "RTF" & "' " & "TEXT;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
 
                         ' HTMLversion mit Absolutepositionierung
                         If FBFieldname.ToUpper.StartsWith("SEL1") Or
@@ -358,17 +358,17 @@ Partial Public Class FrmHauptform
                             FBFieldname.ToUpper.StartsWith("SEL8") Or
                             FBFieldname.ToUpper.StartsWith("SEL9") Then
                             ' Sel-Tabelle als Ziel
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "SEL" & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "SEL" & "' "
 
                         Else
                             'Standard bzw. VK Sonderfall
                             '--------------------------------
 
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "' "
 
                         End If
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "HTMLMS" & "' " & "TEXT;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "HTMLMS" & "' " & "TEXT;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
 
                         ' Offsetversion für MailSysteme 
                         If FBFieldname.ToUpper.StartsWith("SEL1") Or
@@ -381,17 +381,17 @@ Partial Public Class FrmHauptform
                             FBFieldname.ToUpper.StartsWith("SEL8") Or
                             FBFieldname.ToUpper.StartsWith("SEL9") Then
                             ' Sel-Tabelle als Ziel
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "SEL" & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "SEL" & "' "
 
                         Else
                             'Standard bzw. VK Sonderfall
                             '--------------------------------
 
-                            NeuerTabellenname = "Alter Table '" & BP_Tabname & "' "
+                            SQLStatement = "Alter Table '" & BP_Tabname & "' "
 
                         End If
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "HTMLOS" & "' " & "TEXT;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "HTMLOS" & "' " & "TEXT;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
 
 
                         BP_Field_descriptions_Hash.Add(FBFieldname, FieldInfo)
@@ -421,8 +421,8 @@ Partial Public Class FrmHauptform
                 Case "DOUBLE", "SINGLE"
 
                     If Not AlleFelder.Contains(FBFieldname) Then
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "REAL;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "REAL;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                         BP_Field_descriptions_Hash.Add(FBFieldname, FieldInfo)
                     End If
 
@@ -439,8 +439,8 @@ Partial Public Class FrmHauptform
 
 
                     If Not AlleFelder.Contains(FBFieldname) Then
-                        NeuerTabellenname = NeuerTabellenname & " ADD " & "'" & FBFieldname & "' " & "BLOB;"
-                        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                        SQLStatement = SQLStatement & " ADD " & "'" & FBFieldname & "' " & "BLOB;"
+                        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                         BP_Field_descriptions_Hash.Add(FBFieldname, FieldInfo)
                     End If
 
@@ -557,16 +557,16 @@ Partial Public Class FrmHauptform
         ' top-level name matches; "DOKUMENTE_MOB" does not.
         If BP_Tabname.ToUpper = "DOKUMENTE" Then
             If Not AlleFelder.Contains("CSDATA") Then
-                NeuerTabellenname = "Alter Table '" & "DOKUMENTE" & "' ADD " & "'" & "CSDATA" & "' " & "BLOB;"
-                SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                SQLStatement = "Alter Table '" & "DOKUMENTE" & "' ADD " & "'" & "CSDATA" & "' " & "BLOB;"
+                SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                 BP_Field_descriptions_Hash.Add("CSDATA", "CS Binary mit Dokumentendaten")
             End If
             If Not AlleTabellen_mitAllenFeldernFBNamenHash.ContainsKey((BP_Tabname & ":" & "CSDATA")) Then AlleTabellen_mitAllenFeldernFBNamenHash.Add(BP_Tabname & ":" & "CSDATA", "DOKUMENT")
 
             ' Den CSABWDATA in das Feld aufnehmmen
             If Not AlleFelder.Contains("CSABWDATA") Then
-                NeuerTabellenname = "Alter Table '" & "DOKUMENTE" & "' ADD " & "'" & "CSABWDATA" & "' " & "BLOB;"
-                SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                SQLStatement = "Alter Table '" & "DOKUMENTE" & "' ADD " & "'" & "CSABWDATA" & "' " & "BLOB;"
+                SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
                 BP_Field_descriptions_Hash.Add("CSABWDATA", "CS Binary mit Dokumentendaten")
             End If
             If Not AlleTabellen_mitAllenFeldernFBNamenHash.ContainsKey((BP_Tabname & ":" & "CSABWDATA")) Then AlleTabellen_mitAllenFeldernFBNamenHash.Add(BP_Tabname & ":" & "CSABWDATA", "DOKUMENT")
@@ -593,13 +593,13 @@ Partial Public Class FrmHauptform
         ' literal.
         For Each SecondEntry As DictionaryEntry In BP_Field_descriptions_Hash
 
-            NeuerTabellenname = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "' and kommentar='" & SecondEntry.Value.ToString.Replace("'", "''") & "';"
+            SQLStatement = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "' and kommentar='" & SecondEntry.Value.ToString.Replace("'", "''") & "';"
 
-            ExistingCSID = SQLiteGetOneIntegerValue(NeuerTabellenname, 0, Nothing)
+            ExistingCSID = SQLiteGetOneIntegerValue(SQLStatement, 0, Nothing)
 
             If ExistingCSID = 0 Then
-                NeuerTabellenname = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR) values ('" & BPTabname_Mainname.ToUpper & "','" & SecondEntry.Key.ToString & "','" & SecondEntry.Value.ToString.Replace("'", "''") & "');"
-                SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                SQLStatement = "Insert into CS_FELDBEZEICHNUNGEN (TABELLE,FELD,KOMMENTAR) values ('" & BPTabname_Mainname.ToUpper & "','" & SecondEntry.Key.ToString & "','" & SecondEntry.Value.ToString.Replace("'", "''") & "');"
+                SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
             End If
         Next
 
@@ -607,13 +607,13 @@ Partial Public Class FrmHauptform
         For Each SecondEntry As DictionaryEntry In BP_Field_Fieldtype_Hash
             ' The row is found by table and field only. A result of 0 is taken as no row, and
             ' nothing is updated then.
-            NeuerTabellenname = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "';"
+            SQLStatement = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "';"
 
-            ExistingCSID = SQLiteGetOneIntegerValue(NeuerTabellenname, 0, Nothing)
+            ExistingCSID = SQLiteGetOneIntegerValue(SQLStatement, 0, Nothing)
 
             If ExistingCSID <> 0 Then
-                NeuerTabellenname = "Update CS_FELDBEZEICHNUNGEN set FELDTYP='" & SecondEntry.Value.ToString.Replace("'", "''") & "' where csid=" & ExistingCSID.ToString & ";"
-                SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                SQLStatement = "Update CS_FELDBEZEICHNUNGEN set FELDTYP='" & SecondEntry.Value.ToString.Replace("'", "''") & "' where csid=" & ExistingCSID.ToString & ";"
+                SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
             End If
         Next
 
@@ -621,26 +621,26 @@ Partial Public Class FrmHauptform
         ' Only UNICODESTRING sizes are collected. Every other field keeps FELDLAENGE null until
         ' the next statement.
         For Each SecondEntry As DictionaryEntry In BP_Field_Fieldsize_Hash
-            NeuerTabellenname = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "';"
+            SQLStatement = "Select csid from 'CS_FELDBEZEICHNUNGEN' where Tabelle='" & BPTabname_Mainname.ToUpper & "' and Feld='" & SecondEntry.Key.ToString & "';"
 
-            ExistingCSID = SQLiteGetOneIntegerValue(NeuerTabellenname, 0, Nothing)
+            ExistingCSID = SQLiteGetOneIntegerValue(SQLStatement, 0, Nothing)
 
             If ExistingCSID <> 0 Then
-                NeuerTabellenname = "Update CS_FELDBEZEICHNUNGEN set FELDLAENGE=" & SecondEntry.Value.ToString & " where csid=" & ExistingCSID.ToString & ";"
-                SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+                SQLStatement = "Update CS_FELDBEZEICHNUNGEN set FELDLAENGE=" & SecondEntry.Value.ToString & " where csid=" & ExistingCSID.ToString & ";"
+                SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
             End If
         Next
 
         ' Applies to all tables, not only this one.
-        NeuerTabellenname = "Update CS_FELDBEZEICHNUNGEN set FELDLAENGE=0 where FELDLAENGE is null;"
-        SQLiteExecuteSQLNonQuery(NeuerTabellenname, Nothing)
+        SQLStatement = "Update CS_FELDBEZEICHNUNGEN set FELDLAENGE=0 where FELDLAENGE is null;"
+        SQLiteExecuteSQLNonQuery(SQLStatement, Nothing)
 
         ' bei der Haupttabelle abhängig von der fremdsprache jeweils einen Sucheintrag erzeugen
         If KeinArrayIndex Then
-            NeuerTabellenname = "SELECT * FROM sqlite_master WHERE Type = 'index' and tbl_name = '" & BPTabname_Mainname.ToUpper & "';"
+            SQLStatement = "SELECT * FROM sqlite_master WHERE Type = 'index' and tbl_name = '" & BPTabname_Mainname.ToUpper & "';"
             ' The index list is read once before any index is created. The three checks use
             ' different name suffixes, so none of them needs to see an index made by another.
-            SQLiteFillDataset("AlleIndizes", ResultSetType.Datareader, "", NeuerTabellenname, "", Nothing, Nothing)
+            SQLiteFillDataset("AlleIndizes", ResultSetType.Datareader, "", SQLStatement, "", Nothing, Nothing)
 
             ' wenn id-feld existiert,  Name des ID-Indezies, falls
             If SQLiteCheckIfFieldExists(BP_Tabname, "ID", Nothing) Then
