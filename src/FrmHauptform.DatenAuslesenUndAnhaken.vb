@@ -299,17 +299,17 @@ Abbruch:
     End Sub
 
     Private Sub CmdProtokollordner_Öffnen_Click(sender As Object, e As EventArgs) Handles CmdProtokollordner_Öffnen.Click
-        Dim UserWindowsFolder As String = CommonAppDataFolder & "\Protokoll"
+        Dim Protokollordner As String = CommonAppDataFolder & "\Protokoll"
         Dim psi As New ProcessStartInfo()
         Try
-            psi.FileName = UserWindowsFolder
+            psi.FileName = Protokollordner
             psi.WindowStyle = ProcessWindowStyle.Normal
 
             ' With a folder as FileName, Process.Start on .NET Framework goes through the shell
             ' and opens it in Explorer.
             Process.Start(psi)
         Catch ex As Exception
-            Meldung = "Fehler beim Versuch den Protokollordner: " & UserWindowsFolder & " zu öffnen: " & ex.Message
+            Meldung = "Fehler beim Versuch den Protokollordner: " & Protokollordner & " zu öffnen: " & ex.Message
             MessageBox.Show(Meldung)
 
         End Try
@@ -454,19 +454,19 @@ Abbruch:
             ' gives "Artikel (…)", stripped to "Artikel". A top-level node whose Name contains
             ' that name plus "/" (any case) is treated as linked; only the first match is updated.
             Dim HauptTabellenname As String = Microsoft.VisualBasic.Left(e.Node.FullPath, InStr(e.Node.FullPath, "\") - 1)
-            For Each TreeNoldTabelle As TreeNode In TVBPTabellen.Nodes
-                If TreeNoldTabelle.Name.ToLower.Contains(TVKnotenpfadOhneDatensatzanzahl(HauptTabellenname).ToLower & "/") = True Then
+            For Each TreeNodeTabelle As TreeNode In TVBPTabellen.Nodes
+                If TreeNodeTabelle.Name.ToLower.Contains(TVKnotenpfadOhneDatensatzanzahl(HauptTabellenname).ToLower & "/") = True Then
                     ' The handler is detached while the linked table and its children are checked,
                     ' so those changes don't run this method again and don't query SQLite. Their
                     ' entries are therefore added to Alle_Angehakten_Knoten here by hand.
                     RemoveHandler TVBPTabellen.AfterCheck, AddressOf Me.TVBPTabellen_AfterCheck
                     If e.Node.Checked = True Then
-                        Alle_Angehakten_Knoten.Add(TVKnotenpfadOhneDatensatzanzahl(TreeNoldTabelle.FullPath))
+                        Alle_Angehakten_Knoten.Add(TVKnotenpfadOhneDatensatzanzahl(TreeNodeTabelle.FullPath))
                     Else
-                        Alle_Angehakten_Knoten.Remove(TVKnotenpfadOhneDatensatzanzahl(TreeNoldTabelle.FullPath))
+                        Alle_Angehakten_Knoten.Remove(TVKnotenpfadOhneDatensatzanzahl(TreeNodeTabelle.FullPath))
                     End If
-                    TreeNoldTabelle.Checked = e.Node.Checked
-                    CheckAllChildNodes(TreeNoldTabelle, e.Node.Checked)
+                    TreeNodeTabelle.Checked = e.Node.Checked
+                    CheckAllChildNodes(TreeNodeTabelle, e.Node.Checked)
                     AddHandler TVBPTabellen.AfterCheck, AddressOf Me.TVBPTabellen_AfterCheck
                     Exit For
                 End If

@@ -364,25 +364,25 @@ Aufraeumen:
     ''' </summary>
     Sub Werte_in_Registry_Speichern()
 
-        Dim HStr As String
+        Dim StrMandant As String
 
-        HStr = LblMandant.Text
-        If InStr(HStr, ":") > 0 Then
-            HStr = Mid(HStr, InStr(HStr, ":") + 1).Trim
+        StrMandant = LblMandant.Text
+        If InStr(StrMandant, ":") > 0 Then
+            StrMandant = Mid(StrMandant, InStr(StrMandant, ":") + 1).Trim
 
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "DBSQLITE", TxtDBSQLite.Text)
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "TEMPDOKORDNER", TxtTempDokOrdner.Text)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "DBSQLITE", TxtDBSQLite.Text)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "TEMPDOKORDNER", TxtTempDokOrdner.Text)
             ' Check boxes are stored as the strings "1" and "0".
             If ChkOptionOhneLtzAend.Checked = True Then
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "OPTIONOHNELTZAEND", "1")
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "OPTIONOHNELTZAEND", "1")
             Else
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "OPTIONOHNELTZAEND", "0")
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "OPTIONOHNELTZAEND", "0")
             End If
 
             If ChkOptionMirror.Checked = True Then
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "OPTIONMIRROR", "1")
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "OPTIONMIRROR", "1")
             Else
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & HStr, "OPTIONMIRROR", "0")
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\Allerex\BPBackup2SQL\" & StrMandant, "OPTIONMIRROR", "0")
             End If
         End If
     End Sub

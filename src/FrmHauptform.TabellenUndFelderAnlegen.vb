@@ -47,24 +47,24 @@ Partial Public Class FrmHauptform
         TxtZeitStart.Text = Anfangszeit.ToString
         TxtAuslesenAnzahlDatensatzcounter.Text = "0"
         TxtAuslesenAnzahlDatensätze.Text = Alle_Angehakten_Knoten.Count.ToString
-        For Each ICH As String In Alle_Angehakten_Knoten
-            Dim ICH1 = ICH.ToUpper
+        For Each Knoten As String In Alle_Angehakten_Knoten
+            Dim Knotenname = Knoten.ToUpper
 
             ' Names without a backslash are base tables and get their own file; a name such as
             ' "ARTIKEL\ANR" goes into the parent's file ARTIKEL.SQLITE as table ARTIKEL_ANR.
             ' SQLITEDBExists is True only for base tables and gates the price tables below.
-            If ICH1.Contains("\") = False Then
-                SQLiteDatabase = TxtDBSQLite.Text & "\" & ICH1 & ".SQLITE"
+            If Knotenname.Contains("\") = False Then
+                SQLiteDatabase = TxtDBSQLite.Text & "\" & Knotenname & ".SQLITE"
                 SQLITEDBExists = True
             Else
-                SQLiteDatabase = TxtDBSQLite.Text & "\" & Microsoft.VisualBasic.Left(ICH1, InStr(ICH1, "\") - 1) & ".SQLITE"
+                SQLiteDatabase = TxtDBSQLite.Text & "\" & Microsoft.VisualBasic.Left(Knotenname, InStr(Knotenname, "\") - 1) & ".SQLITE"
                 SQLITEDBExists = False
             End If
 
             Call SQLiteConnectToDatabase(SQLiteDatabase, False)
 
             TabCounter = TabCounter + 1
-            Tab = Replacestr(ICH1, "/", "_")
+            Tab = Replacestr(Knotenname, "/", "_")
             Tab = Replacestr(Tab, "\", "_")
             TxtAuslesenAnzahlDatensatzcounter.Text = TabCounter.ToString
             LblPBarFortschritt.Text = TabCounter.ToString & " / " & AnzahlTabellen.ToString
@@ -234,11 +234,11 @@ Partial Public Class FrmHauptform
         'Deshalb jetzt ein anderer weg: Wir lesen alle Knoten die angehakt sind in eiene neue Liste ein und durchlaufen diese Liste.
 
         Dim BPTabellenNameSollAngelegt_was_gibtAus_Hash As New HashSet(Of String)
-        Dim ICH As String
+        Dim Knoten As String
         'Aber nur die Dataset Infos in eine andere Liste eintragen, die keine _ Knoten haben
-        For Each ICH In Alle_Angehakten_Knoten
-            If ICH.Contains("\") = False Then
-                BPTabellenNameSollAngelegt_was_gibtAus_Hash.Add(ICH)
+        For Each Knoten In Alle_Angehakten_Knoten
+            If Knoten.Contains("\") = False Then
+                BPTabellenNameSollAngelegt_was_gibtAus_Hash.Add(Knoten)
             End If
         Next
         AnzahlTabellen = BPTabellenNameSollAngelegt_was_gibtAus_Hash.Count

@@ -154,7 +154,7 @@ Partial Public Class FrmHauptform
 
     Private Sub Cmd1_Auslesen_Click(sender As Object, e As EventArgs) Handles Cmd1_Auslesen.Click
 
-        Dim NodeTxt As String
+        Dim StrMandant As String
 
         Knotengefunden = False
 
@@ -183,13 +183,13 @@ Partial Public Class FrmHauptform
         End If
 
         ' Reiter / Mandant extrahieren und prüfen
-        NodeTxt = LblMandant.Text
+        StrMandant = LblMandant.Text
 
         ' Mandantenauswahl: "Im Programm 0 - 3 gewählt Mandant: 0 - Name"
-        If InStr(NodeTxt, ":") > 0 Then
+        If InStr(StrMandant, ":") > 0 Then
 
             ' Mandant ermitteln
-            NodeTxt = Mid(NodeTxt, InStr(NodeTxt, ":") + 1).Trim
+            StrMandant = Mid(StrMandant, InStr(StrMandant, ":") + 1).Trim
 
             ' Den ausgewählten Pfad in der Registry speichern
             Werte_in_Registry_Speichern()

@@ -28,8 +28,8 @@ Public Class FrmLogin
         CmdDiag.Visible = IsIde()
         Dim csBPbisherigerMandant As String
         Dim strMandantenliste As String
-        Dim lngMandantenliste() As String
-        Dim lngDatabase As Integer
+        Dim Mandanten() As String
+        Dim i As Integer
         Dim csBPVersion As String
         Dim csBüroplusVersion As String
         Dim FehlerProtokollTage As Integer
@@ -98,12 +98,12 @@ Public Class FrmLogin
         ' A stored list without a comma adds nothing to the combo box. Because the combo box is
         ' sorted, stored order does not matter.
         If InStr(strMandantenliste, ",") > 0 Then
-            lngMandantenliste = strMandantenliste.Split(",")
-            For lngDatabase = 0 To lngMandantenliste.Length - 1
+            Mandanten = strMandantenliste.Split(",")
+            For i = 0 To Mandanten.Length - 1
                 ' ComboBPMandant.Text is set only further down, so here it is still empty. This
                 ' test therefore only drops empty entries, such as those left by a trailing comma.
-                If ComboBPMandant.Text.ToUpper <> lngMandantenliste(lngDatabase).ToUpper Then
-                    ComboBPMandant.Items.Add(lngMandantenliste(lngDatabase))
+                If ComboBPMandant.Text.ToUpper <> Mandanten(i).ToUpper Then
+                    ComboBPMandant.Items.Add(Mandanten(i))
                 End If
             Next
         End If

@@ -158,7 +158,7 @@ Module bpnextklein
         Dim Wert_BuildNummerBp As Integer = 0
         Dim Wert_BuildNummerMt As Integer = 0
         Dim Wert_HauptnummerBp As Integer = 0
-        Dim wert_version_mt2 As Integer = 0
+        Dim Wert_HauptnummerMt As Integer = 0
         Dim Wert_Version_BpReg As String = ""
 
         'Büro+
@@ -241,7 +241,7 @@ Module bpnextklein
             Wert_String = Nothing
         End Try
         'Registry auslesen
-        wert_version_mt2 = 0
+        Wert_HauptnummerMt = 0
         'datei exitsiert
         If Not IsNothing(Wert_String) Then
             If File.Exists(Wert_String) Then
@@ -252,11 +252,11 @@ Module bpnextklein
                 If Dateiversion.FileMajorPart > 3000 Then Wert_Version_BpReg = Dateiversion.FileMajorPart
                 If Dateiversion.FileBuildPart > 3000 Then Wert_Version_BpReg = Dateiversion.FileBuildPart
                 Wert_mtVersion = "Topkontor ERP " & New String(Dateiversion.FileVersion.ToCharArray) & "|" & Wert_Version_BpReg
-                wert_version_mt2 = Dateiversion.FileMajorPart
+                Wert_HauptnummerMt = Dateiversion.FileMajorPart
                 Wert_BuildNummerMt = CInt(Wert_Version_BpReg)
             Else
                 Wert_mtVersion = "Topkontor ERP 0|0"
-                wert_version_mt2 = 0
+                Wert_HauptnummerMt = 0
                 Wert_BuildNummerMt = 0
             End If
         Else
@@ -280,12 +280,12 @@ Module bpnextklein
 
                     Wert_mtVersion = "Topkontor ERP " & New String(Dateiversion.FileVersion.ToCharArray) & "|" & Wert_Version_BpReg
 
-                    wert_version_mt2 = Dateiversion.FileMajorPart
+                    Wert_HauptnummerMt = Dateiversion.FileMajorPart
                     Wert_BuildNummerMt = CInt(Wert_Version_BpReg)
 
                 Else
                     Wert_mtVersion = "Topkontor ERP 0|0"
-                    wert_version_mt2 = 0
+                    Wert_HauptnummerMt = 0
                     Wert_BuildNummerMt = 0
                 End If
             Else
@@ -301,10 +301,10 @@ Module bpnextklein
         Else
             BPProgrammversionBuildNummer = Wert_BuildNummerMt
         End If
-        If Wert_HauptnummerBp >= wert_version_mt2 Then
+        If Wert_HauptnummerBp >= Wert_HauptnummerMt Then
             BPProgrammversionHauptnummer = Wert_HauptnummerBp
         Else
-            BPProgrammversionHauptnummer = wert_version_mt2
+            BPProgrammversionHauptnummer = Wert_HauptnummerMt
         End If
 
         ' büro+ is chosen when its build is nonzero and at least the TopKontor build, so büro+

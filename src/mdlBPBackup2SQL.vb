@@ -445,13 +445,13 @@ Lizenzungültig:
         ' Images are embedded in the HTML itself.
         RTFConverter.ImageStyle.IncludeImageInHtml = True
         OutputStr = ""
-        For WW As Integer = 0 To RTFTextteile.Length - 1
+        For i As Integer = 0 To RTFTextteile.Length - 1
 
-            If RTFTextteile(WW).Length > 0 Then
+            If RTFTextteile(i).Length > 0 Then
                 ' This puts back the header that Split removed. Text before the first header also
                 ' gets this prefix.
-                RTFTextteile(WW) = "{\rtf1\" & RTFTextteile(WW)
-                OutputStr = OutputStr & "" & RTFConverter.ConvertString(RTFTextteile(WW))
+                RTFTextteile(i) = "{\rtf1\" & RTFTextteile(i)
+                OutputStr = OutputStr & "" & RTFConverter.ConvertString(RTFTextteile(i))
             End If
         Next
         ' Line breaks are removed from the combined HTML.
